@@ -1,0 +1,352 @@
+Imports System.Data.SqlClient
+Imports Act.Framework
+Imports Act.Framework.Database
+
+Namespace ActivityScheduling
+Partial Friend Module AccessorSync
+
+    ''' <summary>
+    ''' Returns the value of the field's default-value attribute, or an empty string when it has
+    ''' none.
+    ''' </summary>
+    Public Function ReadDefaultValue(ByVal e As Object, ByVal o As FieldKind) As String
+
+        'Remarks: Gets values for standard data types
+
+        Dim t As RecordType
+        Dim i As FieldDescriptor
+
+        t = GetRecordType(o)
+
+        Dim fields As FieldDescriptorCollection = CurrentFramework.Fields.GetFields(t)
+        i = Nothing
+        i = CType(fields(CStr(e)), FieldDescriptor)
+
+        ReadDefaultValue = ""
+
+        For j As Integer = 0 To i.Attributes.Count - 1
+
+            ' The attribute's type name is compared as text. If several attributes match, the last
+            ' one wins.
+            If i.Attributes(j).GetType().ToString() = GetText(13142) Then
+                ReadDefaultValue = CStr(CType(i.Attributes(j), DefaultValueAttribute).Value)
+            End If
+
+        Next
+
+    End Function
+
+    Public Function PersistRecordField(ByVal e As Object, ByVal o As FieldKind, ByVal s As FieldKind2, ByVal ByValff As Boolean, ByVal ByValln As Boolean, ByVal ByValln2 As Boolean, ByVal ByValmap As Boolean, ByVal m As Object, ByVal mlen As Integer, ByVal smap As Object, ByVal lnmap As Object, ByVal ffmap As Integer, ByVal lnm2ap As Integer) As Boolean
+
+        'Remarks: core module for saving information
+        'Purpose: do the updates
+        'Pass db type=the type of data, value of cell and field name
+
+        Dim val As String
+        Dim fi As FieldDescriptor
+        Dim sqlCon As SqlConnection
+        Dim type As RecordType
+
+        type = GetRecordType(o)
+
+        ' Phone templates return here before any lock is taken or any mapping settings are
+        ' written.
+        If s = FieldKind2.PhoneTemplate Then
+            BuildPhoneTemplate(e, o)
+            Return True
+        End If
+
+        ' Any kind with no case of its own keeps this starting value of 0.
+        Dim fieldType As FieldDataType = CType(0, FieldDataType)
+        Dim isField As Boolean = True
+
+        Select Case s
+
+        Case FieldKind2.ShortText
+
+            fieldType = CType(8, FieldDataType)
+
+        Case FieldKind2.Money
+
+            fieldType = CType(11, FieldDataType)
+
+        Case FieldKind2.Number
+
+            fieldType = CType(16, FieldDataType)
+
+        Case FieldKind2.Date
+
+            fieldType = CType(6, FieldDataType)
+
+        Case FieldKind2.Address
+
+            fieldType = CType(10, FieldDataType)
+
+        Case FieldKind2.TrueFalse
+
+            fieldType = CType(12, FieldDataType)
+
+        Case FieldKind2.Currency
+
+            fieldType = CType(13, FieldDataType)
+
+        Case FieldKind2.Phone
+
+            fieldType = CType(0, FieldDataType)
+
+        Case FieldKind2.PhoneTemplate, FieldKind2.AddressTemplate
+            isField = False
+
+        Case FieldKind2.Time
+            fieldType = CType(9, FieldDataType)
+
+        Case FieldKind2.LongText
+            fieldType = CType(5, FieldDataType)
+
+        Case FieldKind2.Percentage
+            fieldType = CType(4, FieldDataType)
+
+        Case FieldKind2.Memo
+            fieldType = CType(1, FieldDataType)
+
+        Case FieldKind2.Text
+            fieldType = CType(3, FieldDataType)
+
+        Case FieldKind2.Decimal
+            fieldType = CType(14, FieldDataType)
+
+        Case FieldKind2.Link
+            fieldType = CType(7, FieldDataType)
+
+        Case FieldKind2.File
+            fieldType = CType(2, FieldDataType)
+
+        Case FieldKind2.Password
+
+            'Passwords (do nothing)
+
+        End Select
+
+        ' Templates are not field descriptors. They are added under a lock and return early, so
+        ' none of the mapping updates below run for them.
+        If Not isField Then
+
+            CurrentFramework.Database.LockDatabase(CType(4, DatabaseLockReason))
+
+            Select Case s
+                Case FieldKind2.PhoneTemplate
+                    Dim phoneMap As New PhoneTemplate(CStr(e), type)  'Phone Map Functionality
+                    CurrentFramework.Templates.Add(phoneMap)
+                Case FieldKind2.AddressTemplate
+                    Dim addressMap As New AddressTemplate(CStr(e), type)  'Address Map Functionality
+                    CurrentFramework.Templates.Add(addressMap)
+            End Select
+
+            CurrentFramework.Database.UnlockDatabase()
+
+            Return True
+
+        End If
+
+        val = CStr(e)
+        ' Each listed text is removed from the given name, so the saved field name can differ from
+        ' e; the check further down relies on that difference.
+        val = Replace(Replace(Replace(Replace(Replace(Replace(Replace(Replace(CStr(e), GetText(5000), ""), GetText(4226), ""), GetText(158), ""), GetText(13234), ""), GetText(13240), ""), GetText(6230), ""), GetText(13246), ""), GetText(13252), "")
+
+        fi = New FieldDescriptor(val, type, fieldType)
+
+        ' This lock is released by the unlock after the SQL step, or by the general catch just
+        ' before it rethrows.
+        CurrentFramework.Database.LockDatabase(CType(4, DatabaseLockReason))
+
+        Try
+            Try
+                ' Any LengthAttribute on the new descriptor is swapped for one built from mlen. A
+                ' failure here is ignored, so the save still runs with the attributes it already
+                ' has.
+                Dim maxLen As New LengthAttribute(mlen)
+                For i As Integer = 0 To fi.Attributes.Count - 1
+
+                    If TypeOf fi.Attributes(i) Is LengthAttribute Then
+                        fi.Attributes(i) = maxLen
+                    End If
+                Next
+            Catch ex As Exception
+            End Try
+            CurrentFramework.Fields.Save(fi) 'Setting Max Length
+        Catch ex As Exception
+            If ex.Message.Contains(GetText(13258)) Then
+                RefreshFieldList(o)
+                Throw New Exception(GetText(13328))
+            End If
+            CurrentFramework.Database.UnlockDatabase()
+            Throw New Exception(ex.Message, ex)
+        End Try
+
+        ' This runs only when the stored name differs from the given one. Both names go through
+        ' the same Replace before being joined into the command text, together with the enum name
+        ' of o.
+        If val <> CStr(e) Then
+
+            sqlCon = New SqlConnection(GetConnectionString())
+            sqlCon.Open()
+            sqlCon.ChangeDatabase(CurrentFramework.DatabaseName)
+
+            Dim sqlComm As SqlCommand = New SqlCommand(GetText(13356) _
+            & Replace(CStr(e), GetText(5556), GetText(13440)) _
+            & GetText(13448) & Replace(val, GetText(5556), GetText(13440)) _
+            & GetText(13498) & [Enum].GetName(GetType(FieldKind), o).ToString() _
+             & GetText(13760), sqlCon)
+            sqlComm.ExecuteNonQuery()
+
+            sqlCon.Close()
+
+        End If
+
+        CurrentFramework.Database.UnlockDatabase()
+
+        ' Each mapping update sits in its own Try, so one failure does not skip the rest and the
+        ' function still returns True.
+        Try
+            UpdateFirstName(e, o, ByValff) 'first name
+        Catch ex As Exception
+        End Try
+
+        Try
+            UpdateLastName(e, o, ByValln) 'last name
+        Catch ex As Exception
+        End Try
+
+        Try
+            UpdateLastName2(e, o, ByValln2) 'last name
+        Catch ex As Exception
+        End Try
+
+        Try
+            If ByValmap Then  'map issue
+                UpdateMap(e, o, m)
+            End If
+        Catch ex As Exception
+        End Try
+
+        'Save last name to be toupper
+        Try
+            If smap <> "" Then UpdateMapToUpper(e, o, smap)
+        Catch ex As Exception
+        End Try
+
+        Try
+            If mlen <> "" Then
+                ' A length of zero is stored as 1.
+                If mlen = 0 Then
+                    mlen = 1
+                End If
+                UpdateMapLen(e, o, mlen)
+            End If
+        Catch ex As Exception
+        End Try
+
+        'Save lastMap
+        Try
+            If lnmap <> "" Then UpdateLastNameMap(e, o, lnmap)
+        Catch ex As Exception
+        End Try
+
+        Try
+            If s = FieldKind2.ShortText Or 9 Then
+                If Not ffmap = "" And Not lnm2ap = "" Then
+                    UpdateMapRegex(e, o, ffmap, lnm2ap)
+                End If
+            End If
+        Catch ex As Exception
+        End Try
+
+        Return True
+
+    End Function
+
+
+    ''' <summary>
+    ''' Sets the display name of field e to o and returns o. On failure it returns the exception
+    ''' message instead.
+    ''' </summary>
+    Public Function LookupFieldValue(ByVal e As Object, ByVal o As Object, ByVal s As FieldKind) As String
+
+        Dim aj As String = ""
+
+        Try
+
+            'Check type
+            Dim type As RecordType = GetRecordType(s)
+            Dim fi As FieldDescriptor = Nothing
+
+            ' Try a direct lookup by name first. If that throws or finds nothing, scan the fields
+            ' for a match on Name or DisplayName.
+            Try
+                fi = CType(CurrentFramework.Fields.GetFields(type)(CStr(e)), FieldDescriptor)
+            Catch ex As Exception
+            End Try
+
+            Try
+                If fi Is Nothing Then
+                    Dim x As FieldDescriptorCollection = CurrentFramework.Fields.GetFields(type)
+                    For j As Integer = 0 To x.Count - 1
+
+                        If x(j).Name.ToString() = CStr(e) Or x(j).DisplayName.ToString() = CStr(e) Then
+                            fi = x(j)
+                            Exit For
+                        End If
+                    Next
+
+                End If
+            Catch ex As Exception
+            End Try
+
+            If fi IsNot Nothing Then
+
+                ' The lock is taken only when a field is found. The unlock below always runs,
+                ' inside its own Try.
+                CurrentFramework.Database.LockDatabase(CType(6, DatabaseLockReason))
+                fi.DisplayName = o
+                CurrentFramework.Fields.Save(fi)
+
+                aj = CStr(o)
+
+            End If
+
+        Catch ex As Exception
+
+            aj = ex.Message
+
+        End Try
+
+        Try
+            CurrentFramework.Database.UnlockDatabase()
+        Catch ex As Exception
+        End Try
+
+        Return aj
+
+    End Function
+
+    ''' <summary>
+    ''' Adds an address template named e under a lock and returns that name.
+    ''' </summary>
+    Public Function BuildAddressTemplate(ByVal e As Object, ByVal o As FieldKind) As String
+
+        Dim type As RecordType
+        Dim aMap As AddressTemplate
+
+        type = GetRecordType(o)
+        aMap = New AddressTemplate(CStr(e), type)
+
+        CurrentFramework.Database.LockDatabase(CType(6, DatabaseLockReason))
+        CurrentFramework.Templates.Add(aMap)
+        CurrentFramework.Database.UnlockDatabase()
+
+        Return CStr(e)
+
+    End Function
+
+End Module
+End Namespace
