@@ -1,6 +1,8 @@
 Namespace ActivityScheduling
     Partial Friend Module AccessorSync
 
+        Public DeveloperMode As Boolean
+        Public CaseModeFailed As Boolean
         ' ---------------- AccessorSync.8/9/10.vb (field definitions) ----------------
         Public Function GetRecordType(ByVal kind As FieldKind) As Act.Framework.Database.RecordType
             Throw New NotImplementedException()

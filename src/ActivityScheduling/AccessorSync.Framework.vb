@@ -87,10 +87,5 @@ Namespace ActivityScheduling
             Return GetString(id)
         End Function
 
-        Public CriteriaColumns As Act.Framework.Lookups.CriteriaColumn()
-        Public CSTR_ContactTable As Object
-        Public DeveloperMode As Boolean
-        Public CaseModeFailed As Boolean
-
     End Module
 End Namespace

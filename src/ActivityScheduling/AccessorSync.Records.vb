@@ -1,6 +1,8 @@
 Namespace ActivityScheduling
     Partial Friend Module AccessorSync
 
+        Public CriteriaColumns As Act.Framework.Lookups.CriteriaColumn()
+        Public CSTR_ContactTable As Object
         ' ---------------- AccessorSync.4.vb (opportunity / company wrappers) ----------------
         Public Function GetStages(ByVal process As Object) As Object
             Throw New NotImplementedException()

@@ -57,7 +57,7 @@ Namespace Act.Framework
         End Sub
     End Class
 
-    Public Class UserManager
+    Partial Public Class UserManager
         Private ReadOnly _users As New List(Of Act.Framework.Users.User)
 
         Public Sub Add(ByVal user As Act.Framework.Users.User)
@@ -69,7 +69,7 @@ Namespace Act.Framework
         End Function
     End Class
 
-    Public Class DatabaseManager
+    Partial Public Class DatabaseManager
         Public Event BeforeDatabaseLock As EventHandler(Of Act.Framework.Database.DatabaseLockInformation)
 
         ''' <summary>True between LockDatabase and UnlockDatabase.</summary>
@@ -91,7 +91,7 @@ Namespace Act.Framework
     End Class
 
     ''' <summary>The field definitions of each record type.</summary>
-    Public Class FieldManager
+    Partial Public Class FieldManager
         Private ReadOnly _fields As New List(Of Act.Framework.Database.FieldDescriptor)
 
         Public Function GetFields(ByVal recordType As Act.Framework.Database.RecordType) As Act.Framework.Database.FieldDescriptorCollection
@@ -114,7 +114,7 @@ Namespace Act.Framework
 End Namespace
 
 Namespace Act.Framework.Users
-    Public Class User
+    Partial Public Class User
         Public Property UserName As String
         Public Property DisplayName As String
         Public Property ContactID As Guid
@@ -124,7 +124,7 @@ End Namespace
 
 Namespace Act.Framework.MutableEntities
     ''' <summary>A record: its field values by column name, saved into the framework's store.</summary>
-    Public MustInherit Class MutableEntity
+    Partial Public MustInherit Class MutableEntity
         Private ReadOnly _values As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
         Private ReadOnly _framework As Act.Framework.ActFramework
 
@@ -159,7 +159,7 @@ Namespace Act.Framework.MutableEntities
     End Class
 
     ''' <summary>The accessor of one field on records: reads and writes the record's value.</summary>
-    Public Class MutableEntityFieldDescriptor
+    Partial Public Class MutableEntityFieldDescriptor
         Inherits PropertyDescriptor
 
         Private ReadOnly _field As Act.Framework.Database.FieldDescriptor
@@ -286,7 +286,7 @@ Namespace Act.Framework.Database
     End Enum
 
     ''' <summary>A field definition: name, record type, data type and attributes.</summary>
-    Public Class FieldDescriptor
+    Partial Public Class FieldDescriptor
         Private ReadOnly _attributes As New List(Of Attribute)
 
         Public Sub New(ByVal name As String, ByVal recordType As RecordType, ByVal dataType As FieldDataType)
@@ -341,7 +341,7 @@ Namespace Act.Framework.Database
         End Property
     End Class
 
-    Public Class FieldDescriptorCollection
+    Partial Public Class FieldDescriptorCollection
         Private ReadOnly _items As List(Of FieldDescriptor)
 
         Public Sub New(ByVal items As IEnumerable(Of FieldDescriptor))
@@ -368,7 +368,7 @@ Namespace Act.Framework.Database
         End Property
     End Class
 
-    Public Class LengthAttribute
+    Partial Public Class LengthAttribute
         Inherits Attribute
 
         Public Sub New(ByVal maximum As Integer)
