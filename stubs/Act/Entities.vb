@@ -6,6 +6,9 @@ Namespace Act.Framework.Contacts
         Public Sub New(ByVal framework As Act.Framework.ActFramework)
             MyBase.New(framework)
         End Sub
+
+        ''' <summary>The ID of the company (account) the contact is linked to.</summary>
+        Public Property CompanyID As Guid
     End Class
 
     Public Class ContactFieldDescriptor
