@@ -4,9 +4,9 @@ Imports System.ComponentModel
 
 Namespace Act.Framework
     Partial Public Class ActFramework
-        Public ReadOnly Property Contacts As ActFramework_Contacts_Unnamed
+        Public ReadOnly Property Contacts As ContactManager
             Get
-                Throw New NotImplementedException()
+                Return New ContactManager(Me)
             End Get
         End Property
         Public ReadOnly Property Lookups As ActFramework_Lookups_Unnamed
@@ -31,12 +31,23 @@ Namespace Act.Framework
         End Property
     End Class
 
-    Public Class ActFramework_Contacts_Unnamed
+    ''' <summary>The contacts of the framework's store.</summary>
+    Public Class ContactManager
+        Private ReadOnly _fw As ActFramework
+
+        Public Sub New(ByVal fw As ActFramework)
+            _fw = fw
+        End Sub
+
+        ''' <summary>The saved contacts with these IDs, in the order of the IDs.</summary>
         Public Function GetContactsByID(ByVal sort As Object, ByVal ids As Guid()) As Act.Framework.Contacts.ContactList
-            Throw New NotImplementedException()
+            Dim all As List(Of Act.Framework.Contacts.Contact) = _fw.GetRecords(Of Act.Framework.Contacts.Contact)()
+            Return New Act.Framework.Contacts.ContactList(ids.SelectMany(Function(id) all.Where(Function(c) c.ID = id)))
         End Function
+
+        ''' <summary>The saved contacts linked to the company (account) with this ID.</summary>
         Public Function GetContactsByAccount(ByVal sort As Object, ByVal accountId As Guid) As Act.Framework.Contacts.ContactList
-            Throw New NotImplementedException()
+            Return New Act.Framework.Contacts.ContactList(_fw.GetRecords(Of Act.Framework.Contacts.Contact)().Where(Function(c) c.CompanyID = accountId))
         End Function
         Public Function GetContactFieldDescriptor(ByVal name As String, ByVal flag1 As Boolean, ByVal flag2 As Boolean) As Act.Framework.Contacts.ContactFieldDescriptor
             Throw New NotImplementedException()
@@ -98,6 +109,38 @@ Namespace Act.Framework
     End Class
 End Namespace
 
+Namespace Act.Framework.MutableEntities
+    ''' <summary>A read-only list of records: Count, index, enumeration.</summary>
+    Public Class RecordList(Of T)
+        Implements IEnumerable(Of T)
+        Private ReadOnly _items As List(Of T)
+
+        Public Sub New(ByVal items As IEnumerable(Of T))
+            _items = items.ToList()
+        End Sub
+
+        Public ReadOnly Property Count As Integer
+            Get
+                Return _items.Count
+            End Get
+        End Property
+
+        Default Public ReadOnly Property Item(ByVal index As Integer) As T
+            Get
+                Return _items(index)
+            End Get
+        End Property
+
+        Public Function GetEnumerator() As IEnumerator(Of T) Implements IEnumerable(Of T).GetEnumerator
+            Return _items.GetEnumerator()
+        End Function
+
+        Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
+            Return _items.GetEnumerator()
+        End Function
+    End Class
+End Namespace
+
 Namespace Act.Framework.Contacts
     Partial Public Class Contact
         Public Property FullName As String
@@ -116,11 +159,10 @@ Namespace Act.Framework.Contacts
     End Class
 
     Public Class ContactList
-        Default Public ReadOnly Property Item(ByVal index As Integer) As Contact
-            Get
-                Throw New NotImplementedException()
-            End Get
-        End Property
+        Inherits Act.Framework.MutableEntities.RecordList(Of Contact)
+        Public Sub New(ByVal items As IEnumerable(Of Contact))
+            MyBase.New(items)
+        End Sub
     End Class
 
 End Namespace
