@@ -2,198 +2,227 @@ Namespace ActivityScheduling
     Partial Friend Module AccessorSync
 
         ' ---------------- AccessorSync.3.vb (activity template wrappers) ----------------
+
+        ''' <summary>The template TryCreateActivity saved last; CreateActivityRecord returns it.</summary>
+        Private _lastSavedTemplate As Act.Framework.Activities.ActivityTemplate
+
         Public Function GetActivityManager(ByVal framework As Object) As Object
-            Throw New NotImplementedException()
+            Return framework.Activities
         End Function
         Public Function CreateActivityTemplate(ByVal activityManager As Object) As Object
-            Throw New NotImplementedException()
+            Return activityManager.CreateActivityTemplate()
         End Function
         Public Function GetLength(ByVal text As Object) As Integer
-            Throw New NotImplementedException()
+            Return Len(text)
         End Function
         Public Function FileExists(ByVal path As Object) As Boolean
-            Throw New NotImplementedException()
+            Return IO.File.Exists(CStr(path))
         End Function
         Public Function CreateAttachment(ByVal attachmentManager As Object, ByVal mate As Act.Framework.SupplementalFiles.AttachmentMate, ByVal path As Object, ByVal displayName As Object, ByVal flag As Boolean) As Object
-            Throw New NotImplementedException()
+            Return attachmentManager.CreateAttachment(mate, CStr(path), CStr(displayName), flag)
         End Function
         Public Function GetAttachmentManager(ByVal framework As Object) As Object
-            Throw New NotImplementedException()
+            Return framework.SupplementalFileManager
         End Function
         Public Function GetFileName(ByVal path As Object) As Object
-            Throw New NotImplementedException()
+            Return IO.Path.GetFileName(CStr(path))
         End Function
+        ''' <summary>The folder for files made on the way (the temp folder, as AccessorSync.2.vb uses).</summary>
         Public Function GetWorkFolder() As Object
-            Throw New NotImplementedException()
+            Return IO.Path.GetTempPath()
         End Function
         Public Function ReplaceText(ByVal text As Object, ByVal find As Object, ByVal replacement As Object) As Object
-            Throw New NotImplementedException()
+            Return Replace(CStr(text), CStr(find), CStr(replacement))
         End Function
+        ''' <summary>The file's extension without its dot.</summary>
         Public Function GetExtension(ByVal path As Object) As Object
-            Throw New NotImplementedException()
+            Return Mid(IO.Path.GetExtension(CStr(path)), 2)
         End Function
         Public Function MidText(ByVal text As Object, ByVal start As Integer, ByVal length As Integer) As Object
-            Throw New NotImplementedException()
+            Return Mid(CStr(text), start, length)
         End Function
         Public Function GetDirectoryName(ByVal path As Object) As Object
-            Throw New NotImplementedException()
+            Return IO.Path.GetDirectoryName(CStr(path))
         End Function
         Public Sub AddAttachment(ByVal template As Object, ByVal attachment As Object)
-            Throw New NotImplementedException()
+            template.Attachment = attachment
         End Sub
         Public Sub SetNotes(ByVal template As Object, ByVal notes As String)
-            Throw New NotImplementedException()
+            template.Details = notes
         End Sub
         Public Sub SetStartTime(ByVal template As Object, ByVal value As Date)
-            Throw New NotImplementedException()
+            template.StartDateTime = value
         End Sub
         Public Sub SetEndTime(ByVal template As Object, ByVal value As Date)
-            Throw New NotImplementedException()
+            template.EndDateTime = value
         End Sub
         Public Sub SetActivityType(ByVal template As Object, ByVal activityType As Object)
-            Throw New NotImplementedException()
+            template.ActivityType = activityType
         End Sub
         Public Function GetActivityType(ByVal template As Object) As Object
-            Throw New NotImplementedException()
+            Return template.ActivityType
         End Function
         Public Function GetStandardActivityType(ByVal activityManager As Object, ByVal kind As Act.Framework.Activities.StandardActivityType) As Object
-            Throw New NotImplementedException()
+            Return activityManager.GetActivityType(kind)
         End Function
         Public Sub SetAutoFollowup(ByVal template As Object, ByVal value As Boolean)
-            Throw New NotImplementedException()
+            template.AutoFollowup = value
         End Sub
         Public Sub SetNoSkipWeekend(ByVal template As Object, ByVal value As Boolean)
-            Throw New NotImplementedException()
+            template.NoSkipWeekend = value
         End Sub
         Public Sub SetNextDays(ByVal template As Object, ByVal days As Integer)
-            Throw New NotImplementedException()
+            template.NextDays = days
         End Sub
         Public Function GetUserName(ByVal user As Object) As Object
-            Throw New NotImplementedException()
+            Return user.UserName
         End Function
+        ''' <summary>The user of that user name (any case); throws when there is none.</summary>
         Public Function FindUser(ByVal userManager As Object, ByVal name As Object) As Object
-            Throw New NotImplementedException()
+            For Each user As Act.Framework.Users.User In GetAllUsers(userManager)
+                If String.Equals(user.UserName, CStr(name), StringComparison.OrdinalIgnoreCase) Then Return user
+            Next
+            Throw New ArgumentException("No user is named " & CStr(name) & ".")
         End Function
         Public Function GetUserManager(ByVal framework As Object) As Object
-            Throw New NotImplementedException()
+            Return framework.Users
         End Function
         Public Function ContainsText(ByVal text As Object, ByVal find As Object) As Boolean
-            Throw New NotImplementedException()
+            Return InStr(CStr(text), CStr(find)) > 0
         End Function
         Public Function SplitText(ByVal text As Object, ByVal separators As Char()) As Object
-            Throw New NotImplementedException()
+            Return CStr(text).Split(separators)
         End Function
+        ''' <summary>The user whose key (user ID) is this text, in any case; throws when there is none.</summary>
         Public Function FindUserByKey(ByVal key As Object) As Object
-            Throw New NotImplementedException()
+            For Each user As Act.Framework.Users.User In GetAllUsers(GetUserManager(GetFramework()))
+                If String.Equals(user.ID.ToString(), CStr(key), StringComparison.OrdinalIgnoreCase) Then Return user
+            Next
+            Throw New ArgumentException("No user has the key " & CStr(key) & ".")
         End Function
         Public Function GetCurrentUser(ByVal framework As Object) As Object
-            Throw New NotImplementedException()
+            Return framework.CurrentUser
         End Function
         Public Function GetAllUsers(ByVal userManager As Object) As Object
-            Throw New NotImplementedException()
+            Return userManager.GetAllUsers()
         End Function
         Public Function GetItem(ByVal list As Object, ByVal index As Integer) As Object
-            Throw New NotImplementedException()
+            Return list(index)
         End Function
         Public Function GetContactsByID(ByVal contactManager As Object, ByVal sort As Object, ByVal ids As Guid()) As Object
-            Throw New NotImplementedException()
+            Return contactManager.GetContactsByID(sort, ids)
         End Function
         Public Function GetContactManager(ByVal framework As Object) As Object
-            Throw New NotImplementedException()
+            Return framework.Contacts
         End Function
         Public Function GetContactId(ByVal user As Object) As Object
-            Throw New NotImplementedException()
+            Return user.ContactID
         End Function
         Public Function LowerText(ByVal text As Object) As Object
-            Throw New NotImplementedException()
+            Return LCase(CStr(text))
         End Function
         Public Function TrimText(ByVal text As Object) As Object
-            Throw New NotImplementedException()
+            Return Trim(CStr(text))
         End Function
         Public Function GetDisplayName(ByVal user As Object) As Object
-            Throw New NotImplementedException()
+            Return user.DisplayName
         End Function
         Public Function GetUserId(ByVal user As Object) As Object
-            Throw New NotImplementedException()
+            Return user.ID
         End Function
         Public Function GetContactName(ByVal contact As Object) As Object
-            Throw New NotImplementedException()
+            Return contact.FullName
         End Function
+        ''' <summary>The first contact FilterContacts finds; Nothing when it finds none.</summary>
         Public Function FindContactByField(ByVal fieldName As Object, ByVal value As Object, ByVal op As Act.Framework.Lookups.OperatorEnum) As Act.Framework.Contacts.Contact
-            Throw New NotImplementedException()
+            Dim found As Act.Framework.Contacts.ContactList = FilterContacts(fieldName, value, op)
+            If found Is Nothing OrElse found.Count = 0 Then Return Nothing
+            Return found(0)
         End Function
         Public Function GetCount(ByVal list As Object) As Integer
-            Throw New NotImplementedException()
+            Return list.Count
         End Function
         Public Function GetId(ByVal item As Object) As Object
-            Throw New NotImplementedException()
+            Return item.ID
         End Function
         Public Sub AddContact(ByVal contacts As Object, ByVal contact As Object)
-            Throw New NotImplementedException()
+            contacts.Add(contact)
         End Sub
         Public Function GetTemplateContacts(ByVal template As Object) As Object
-            Throw New NotImplementedException()
+            Return template.Contacts
         End Function
         Public Function GetPriority(ByVal activityManager As Object, ByVal priorityName As Object) As Object
-            Throw New NotImplementedException()
+            Return activityManager.GetActivityPriority(CStr(priorityName))
         End Function
+        ''' <summary>
+        ''' The calendar grant of the user with this user ID to the current user (Nothing when none).
+        ''' The host looks grantors up by the user's contact ID.
+        ''' </summary>
         Public Function GetGrantor(ByVal calendarDelegateManager As Object, ByVal userId As Object) As Object
-            Throw New NotImplementedException()
+            For Each user As Act.Framework.Users.User In GetAllUsers(GetUserManager(GetFramework()))
+                If user.ID.Equals(userId) Then Return calendarDelegateManager.GetCalendarDelegateGrantor(user.ContactID)
+            Next
+            Return Nothing
         End Function
         Public Function GetCalendarDelegateManager(ByVal framework As Object) As Object
-            Throw New NotImplementedException()
+            Return framework.CalendarDelegates
         End Function
         Public Sub SetScheduledBy(ByVal template As Object, ByVal grantor As Object)
-            Throw New NotImplementedException()
+            template.ScheduledBy = grantor
         End Sub
         Public Sub SetScheduledFor(ByVal template As Object, ByVal userId As Guid)
-            Throw New NotImplementedException()
+            template.ScheduledFor = userId
         End Sub
         Public Sub SetPriority(ByVal template As Object, ByVal priority As Object)
-            Throw New NotImplementedException()
+            template.Priority = priority
         End Sub
         Public Sub SetFollowupNotes(ByVal template As Object, ByVal notes As String)
-            Throw New NotImplementedException()
+            template.FollowupNotes = notes
         End Sub
         Public Sub SetUseLastConnectedPC(ByVal template As Object, ByVal value As Boolean)
-            Throw New NotImplementedException()
+            template.UseLastConnectedPC = value
         End Sub
         Public Sub SetUsers(ByVal template As Object, ByVal users As Object)
-            Throw New NotImplementedException()
+            template.Users = users
         End Sub
         Public Sub SetRegarding(ByVal template As Object, ByVal regarding As Object)
-            Throw New NotImplementedException()
+            template.RegardingItems = regarding
         End Sub
         Public Sub SetAttachFileName(ByVal template As Object, ByVal fileName As String)
-            Throw New NotImplementedException()
+            template.AttachFileName = fileName
         End Sub
         Public Function GetCollectionCount(ByVal collection As Object) As Integer
-            Throw New NotImplementedException()
+            Return GetCount(collection)
         End Function
         Public Function GetGrantorContactId(ByVal grantor As Object) As Object
-            Throw New NotImplementedException()
+            Return grantor.ContactID
         End Function
         Public Sub SaveTemplate(ByVal template As Object)
-            Throw New NotImplementedException()
+            template.Save()
+            _lastSavedTemplate = CType(template, Act.Framework.Activities.ActivityTemplate)
         End Sub
         Public Function GetMessage(ByVal ex As Exception) As String
-            Throw New NotImplementedException()
+            Return ex.Message
         End Function
         Public Function GetStackTrace(ByVal ex As Exception) As String
-            Throw New NotImplementedException()
+            Return ex.StackTrace
         End Function
         Public Function GetRegardingItem(ByVal list As Object, ByVal index As Integer) As Object
-            Throw New NotImplementedException()
+            Return GetItem(list, index)
         End Function
         Public Function GetUserItem(ByVal list As Object, ByVal index As Integer) As Object
-            Throw New NotImplementedException()
+            Return GetItem(list, index)
         End Function
         Public Function GetOpportunityItem(ByVal list As Object, ByVal index As Integer) As Object
-            Throw New NotImplementedException()
+            Return GetItem(list, index)
         End Function
         Public Function GetOpportunityId(ByVal opportunity As Object) As Object
-            Throw New NotImplementedException()
+            Return GetId(opportunity)
         End Function
+        ''' <summary>
+        ''' TryCreateActivity's work (the arguments in the same order), returning the activity it
+        ''' saved; Nothing when it failed.
+        ''' </summary>
         Public Function CreateActivityRecord(ByVal contactIds As Object, ByVal regardingIds As Object, ByVal userIds As Object,
                                              ByVal startDate As DateTime, ByVal dueDate As DateTime, ByVal subject As Object,
                                              ByVal notes As Object, ByVal flag8 As Boolean, ByVal flag9 As Boolean, ByVal count10 As Integer,
@@ -203,9 +232,11 @@ Namespace ActivityScheduling
                                              ByVal grantorDelegate As Act.Framework.Users.User, ByVal grantor As Act.Framework.Users.User,
                                              ByVal opportunityList As Act.Framework.Opportunities.OpportunityList,
                                              ByVal attachFromAttachmentIdWithFileName As String) As Act.Framework.Activities.Activity
-            Throw New NotImplementedException()
+            If Not TryCreateActivity(contactIds, regardingIds, userIds, startDate, dueDate, subject, notes, flag8, flag9, count10,
+                                     attachFileName, followupSubject, activityDelegate, useLastConnectedPC, followupNotes, priority,
+                                     grantorDelegate, grantor, opportunityList, attachFromAttachmentIdWithFileName) Then Return Nothing
+            Return _lastSavedTemplate
         End Function
-
 
     End Module
 End Namespace

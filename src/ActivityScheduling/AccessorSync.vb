@@ -49,10 +49,10 @@ Namespace ActivityScheduling
                 ' record.
                 If contacts Is Nothing Then
                     contacts = goCA.Contacts.GetContactsByID(Nothing, New Guid() {goCA.CurrentUser.ContactID})
-                ElseIf Len(contacts) = 0 Then
+                ElseIf contacts.Count = 0 Then
                     contacts = goCA.Contacts.GetContactsByID(Nothing, New Guid() {goCA.CurrentUser.ContactID})
                 End If
-                strResults = strResults & "" & Len(contacts) & ""
+                strResults = strResults & "" & contacts.Count & ""
 
                 If regarding Is Nothing Then
                     regarding = ""
@@ -69,13 +69,13 @@ Namespace ActivityScheduling
 
                 ' Companies, groups and opportunities are linked only when non-empty. Update below
                 ' saves these links with the history.
-                If companies IsNot Nothing AndAlso Len(companies) > 0 Then
+                If companies IsNot Nothing AndAlso companies.Count > 0 Then
                     objHistory.SetCompanies(companies)
                 End If
-                If groups IsNot Nothing AndAlso Len(groups) > 0 Then
+                If groups IsNot Nothing AndAlso groups.Count > 0 Then
                     objHistory.SetGroups(groups)
                 End If
-                If opportunities IsNot Nothing AndAlso Len(opportunities) > 0 Then
+                If opportunities IsNot Nothing AndAlso opportunities.Count > 0 Then
                     objHistory.SetOpportunities(opportunities)
                 End If
 
