@@ -12,8 +12,9 @@ Namespace ActivityScheduling
         Public Property Phone As String
         Public Property FieldNames As String()
         Public Property FieldValues As String()
+        ''' <summary>How many FieldNames (paired by index with FieldValues) there are.</summary>
         Public Function FieldCount() As Integer
-            Throw New NotImplementedException()
+            Return FieldNames.Length
         End Function
     End Class
 End Namespace
