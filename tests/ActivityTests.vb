@@ -45,9 +45,9 @@ Public Class ActivityTests
         fw.Histories.HistoryTypes.Add(New Act.Framework.Histories.HistoryType(5, "Phone Call"))
         Dim file As String = TempFile()
         Dim contacts = fw.Contacts.GetContactsByID(Nothing, New Guid() {ann.ContactID})
-        Dim companies As New List(Of Object) From {New Act.Framework.Companies.Company(fw)}
-        Dim groups As New List(Of Object) From {New Act.Framework.Groups.Group(fw)}
-        Dim opportunities As New List(Of Object) From {New Act.Framework.Opportunities.Opportunity(fw)}
+        Dim companies As New Act.Framework.Companies.CompanyList({New Act.Framework.Companies.Company(fw)})
+        Dim groups As New Act.Framework.Groups.GroupList({New Act.Framework.Groups.Group(fw)})
+        Dim opportunities As New Act.Framework.Opportunities.OpportunityList(fw, {New Act.Framework.Opportunities.Opportunity(fw)})
 
         Dim id As String = ActivityScheduling.AccessorSync.CreateActivityHistory(contacts, file, t0, "Called", "Left a message", "phone call", companies, groups, opportunities, 1800)
 
@@ -94,9 +94,10 @@ Public Class ActivityTests
     Public Sub SchedulingUsesTheNamedUsersCalendarOnlyWhenHeGrantedIt()
         fw.CalendarDelegates.Grant(ann, meUser)
         Dim c = ContactOf(bob)
-        ' Ann granted her calendar: found by display name in any case.
+        ' No user named: a plain template, on the current user's calendar.
         ActivityScheduling.AccessorSync.ScheduleActivity(c, t0, t0, Nothing, "a", "")
         Xunit.Assert.Equal(meUser.ID, LastActivity().ScheduledFor)
+        ' Ann granted her calendar: found by display name in any case.
         ActivityScheduling.AccessorSync.ScheduleActivity(c, t0, t0, Nothing, "b", "", scheduledForUserName:="ANN ARCHER")
         Xunit.Assert.Equal(ann.ID, LastActivity().ScheduledFor)
         ' Bob is a user but granted nothing, so a plain template (the current user's) is used.
@@ -108,8 +109,12 @@ Public Class ActivityTests
     Public Sub TryLogActivityWithAttachmentAndForUserSaveTheActivity()
         Dim name As String = "agenda-" & Guid.NewGuid().ToString("N") & ".txt"
         Dim bytes As Byte() = {1, 2, 3}
+        Dim companies As New Act.Framework.Companies.CompanyList({New Act.Framework.Companies.Company(fw)})
+        Dim groups As New Act.Framework.Groups.GroupList({New Act.Framework.Groups.Group(fw)})
+        Dim opportunity As New Act.Framework.Opportunities.Opportunity(fw)
         Xunit.Assert.True(ActivityScheduling.AccessorSync.TryLogActivityWithAttachment(New List(Of Act.Framework.Contacts.Contact) From {ContactOf(ann)}, t0, t0.AddHours(1), "Lunch", "Cafe",
-            Reminder:=True, ReminderInterval:=10, EventNotes:="Table for two", Priority:="high", Description:="Monthly", RecordID:=bob.ID.ToString().ToUpper(), FileAttachment:=bytes, Attachment:=name))
+            Reminder:=True, ReminderInterval:=10, EventNotes:="Table for two", Priority:="high", Description:="Monthly", RecordID:=bob.ID.ToString().ToUpper(), FileAttachment:=bytes, Attachment:=name,
+            companies:=companies, groups:=groups, opportunities:=New Act.Framework.Opportunities.OpportunityList(fw, {opportunity})))
         Dim a = LastActivity()
         Xunit.Assert.Equal(ContactOf(ann), a.Contacts.Single())
         ' The owner is the user whose ID is RecordID.
@@ -119,6 +124,9 @@ Public Class ActivityTests
         Xunit.Assert.Equal(Drawing.Color.Blue, a.Color)
         Xunit.Assert.Equal((name, Act.Framework.SupplementalFiles.AttachmentMate.Url), (a.Attachment.DisplayName, a.Attachment.Mate))
         Xunit.Assert.Equal(bytes, IO.File.ReadAllBytes(a.Attachment.FileName))
+        Xunit.Assert.Same(companies, a.Companies)
+        Xunit.Assert.Same(groups, a.Groups)
+        Xunit.Assert.Same(opportunity, a.OpportunitySelection.Single())
 
         Xunit.Assert.True(ActivityScheduling.AccessorSync.TryLogActivityForUser(New List(Of Act.Framework.Contacts.Contact) From {ContactOf(bob)}, Nothing, Nothing, Nothing, t0, t0.AddHours(1), "Call back", "Phone",
             EventNotes:="About the offer", AppointmentColor:=&HFF112233))
