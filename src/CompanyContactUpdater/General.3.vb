@@ -22,7 +22,7 @@ Partial Public Module General
                 ' The text left after removing the marker is parsed as a TimeSpan and added to
                 ' today's midnight. A parse failure goes to the CDate fallback.
                 If s.Contains("o FB") Then
-                    Dim strHours As String = Replace(UCase(s), "o FB", "")
+                    Dim strHours As String = Replace(UCase(s), "O FB", "")
 
                     Dim tmpDate As DateTime
                     tmpDate = Today
