@@ -23,9 +23,9 @@ Namespace ActivityScheduling
 
             '-- check for ext 
             Try
-                ' Mid throws when the number is shorter than the six-character window, and the
+                ' Mid throws when the number is shorter than the five-character window, and the
                 ' empty Catch then leaves the number unchanged.
-                If Mid(telNumber, Len(telNumber) - 5, 6) = " x   " Then
+                If Mid(telNumber, Len(telNumber) - 4, 5) = " x   " Then
                     ' Keeps everything but the last five characters and trims surrounding spaces.
                     telNumber = Trim(Mid(telNumber, 1, Len(telNumber) - 5))
                 End If

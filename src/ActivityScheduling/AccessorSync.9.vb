@@ -236,7 +236,7 @@ Partial Friend Module AccessorSync
         End Try
 
         Try
-            If mlen <> "" Then
+            If CStr(mlen) <> "" Then
                 ' A length of zero is stored as 1.
                 If mlen = 0 Then
                     mlen = 1
@@ -254,7 +254,7 @@ Partial Friend Module AccessorSync
 
         Try
             If s = FieldKind2.ShortText Or 9 Then
-                If Not ffmap = "" And Not lnm2ap = "" Then
+                If Not CStr(ffmap) = "" And Not CStr(lnm2ap) = "" Then
                     UpdateMapRegex(e, o, ffmap, lnm2ap)
                 End If
             End If

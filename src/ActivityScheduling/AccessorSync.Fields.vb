@@ -4,38 +4,68 @@ Namespace ActivityScheduling
         Public DeveloperMode As Boolean
         Public CaseModeFailed As Boolean
         ' ---------------- AccessorSync.8/9/10.vb (field definitions) ----------------
+        ''' <summary>The host record type of a record kind: the same number (Activity is 4).</summary>
         Public Function GetRecordType(ByVal kind As FieldKind) As Act.Framework.Database.RecordType
-            Throw New NotImplementedException()
+            Return CType(kind, Act.Framework.Database.RecordType)
         End Function
-        Public Sub BuildPhoneTemplate(ByVal name As Object, ByVal kind As FieldKind)
-            Throw New NotImplementedException()
-        End Sub
+        ''' <summary>
+        ''' Adds a phone template named e under a lock and returns that name: the twin of
+        ''' BuildAddressTemplate.
+        ''' </summary>
+        Public Function BuildPhoneTemplate(ByVal e As Object, ByVal o As FieldKind) As String
+            Dim pMap As New Act.Framework.Database.PhoneTemplate(CStr(e), GetRecordType(o))
+            CurrentFramework.Database.LockDatabase(CType(6, Act.Framework.Database.DatabaseLockReason))
+            CurrentFramework.Templates.Add(pMap)
+            CurrentFramework.Database.UnlockDatabase()
+            Return CStr(e)
+        End Function
+        ''' <summary>
+        ''' Called after a save found the field already there. The field lists are read from the
+        ''' framework on every call and nothing is kept here, so there is nothing to refresh.
+        ''' </summary>
         Public Sub RefreshFieldList(ByVal kind As FieldKind)
-            Throw New NotImplementedException()
         End Sub
+
+        ''' <summary>
+        ''' The mapping settings PersistRecordField records for each field it creates, by record kind
+        ''' and field name.
+        ''' </summary>
+        Public ReadOnly FieldMappings As New Dictionary(Of Tuple(Of FieldKind, String), FieldMapping)
+
+        Private Function MappingOf(ByVal fieldName As Object, ByVal kind As FieldKind) As FieldMapping
+            Dim key As Tuple(Of FieldKind, String) = Tuple.Create(kind, CStr(fieldName))
+            If Not FieldMappings.ContainsKey(key) Then FieldMappings(key) = New FieldMapping()
+            Return FieldMappings(key)
+        End Function
+        ''' <summary>Whether the field takes the first name.</summary>
         Public Sub UpdateFirstName(ByVal fieldName As Object, ByVal kind As FieldKind, ByVal value As Boolean)
-            Throw New NotImplementedException()
+            MappingOf(fieldName, kind).FirstName = value
         End Sub
+        ''' <summary>Whether the field takes the last name.</summary>
         Public Sub UpdateLastName(ByVal fieldName As Object, ByVal kind As FieldKind, ByVal value As Boolean)
-            Throw New NotImplementedException()
+            MappingOf(fieldName, kind).LastName = value
         End Sub
+        ''' <summary>Whether the field takes the second last name.</summary>
         Public Sub UpdateLastName2(ByVal fieldName As Object, ByVal kind As FieldKind, ByVal value As Boolean)
-            Throw New NotImplementedException()
+            MappingOf(fieldName, kind).LastName2 = value
         End Sub
         Public Sub UpdateMap(ByVal fieldName As Object, ByVal kind As FieldKind, ByVal map As Object)
-            Throw New NotImplementedException()
+            MappingOf(fieldName, kind).Map = map
         End Sub
+        ''' <summary>The map whose value is stored in upper case.</summary>
         Public Sub UpdateMapToUpper(ByVal fieldName As Object, ByVal kind As FieldKind, ByVal map As Object)
-            Throw New NotImplementedException()
+            MappingOf(fieldName, kind).MapToUpper = map
         End Sub
         Public Sub UpdateMapLen(ByVal fieldName As Object, ByVal kind As FieldKind, ByVal length As Integer)
-            Throw New NotImplementedException()
+            MappingOf(fieldName, kind).MapLength = length
         End Sub
         Public Sub UpdateLastNameMap(ByVal fieldName As Object, ByVal kind As FieldKind, ByVal map As Object)
-            Throw New NotImplementedException()
+            MappingOf(fieldName, kind).LastNameMap = map
         End Sub
+        ''' <summary>The two numbers of the field's pattern map (first name, second last name).</summary>
         Public Sub UpdateMapRegex(ByVal fieldName As Object, ByVal kind As FieldKind, ByVal first As Integer, ByVal second As Integer)
-            Throw New NotImplementedException()
+            MappingOf(fieldName, kind).RegexFirst = first
+            MappingOf(fieldName, kind).RegexSecond = second
         End Sub
 
         ' ---------------- AccessorSync.11/12/13/15.vb (field values) ----------------
@@ -93,56 +123,81 @@ Namespace ActivityScheduling
         Public Function NormalizeKey(ByVal key As Object) As Object
             Return Trim(CStr(key))
         End Function
+        ''' <summary>Whether SourceRecords holds a conversion for the same field.</summary>
         Public Function NeedsLookup(ByVal conversion As LookupContainer.FieldConversion) As Boolean
-            Throw New NotImplementedException()
+            Return FindMatchingEntry(conversion) IsNot Nothing
         End Function
+        ''' <summary>The conversion SourceRecords holds for the same field.</summary>
         Public Function LookupConversion(ByVal conversion As LookupContainer.FieldConversion) As LookupContainer.FieldConversion
-            Throw New NotImplementedException()
+            Return FindMatchingEntry(conversion)
         End Function
+        ''' <summary>The number to write into a field of floating-point numbers.</summary>
         Public Function ToNumber(ByVal value As Double) As Object
-            Throw New NotImplementedException()
+            Return value
         End Function
+
+        ''' <summary>The record kind registered for each field name.</summary>
+        Public ReadOnly FieldKinds As New Dictionary(Of String, FieldKind)
+
+        ''' <summary>Registers the field's kind. flag is False at the only call.</summary>
         Public Sub RegisterFieldKind(ByVal fieldName As String, ByVal kind As FieldKind, ByVal flag As Boolean)
-            Throw New NotImplementedException()
+            FieldKinds(fieldName) = kind
         End Sub
         Public Function ReadTypeName(ByVal t As Type) As Object
-            Throw New NotImplementedException()
+            Return GetTypeName(t)
         End Function
         Public Function NormalizeName(ByVal name As Object) As Object
-            Throw New NotImplementedException()
+            Return NormalizeKey(name)
         End Function
+        ''' <summary>Starts SourceRecords as an empty list of conversions when no caller has set it.</summary>
         Public Sub InitializeLookups()
-            Throw New NotImplementedException()
+            If SourceRecords Is Nothing Then SourceRecords = New LookupContainer.FieldConversion() {}
         End Sub
         ''' <summary>The simple name of a type, e.g. "String", "Int32", "Contact".</summary>
         Public Function GetTypeName(ByVal t As Type) As Object
             Return t.Name
         End Function
+        ''' <summary>The table of a record type name, e.g. "Contact" → "TBL_CONTACT".</summary>
         Public Function GetTableName(ByVal typeName As Object) As Object
-            Throw New NotImplementedException()
+            Return "TBL_" & UCase(CStr(typeName))
         End Function
         Public Function IsMapped(ByVal conversion As LookupContainer.FieldConversion) As Boolean
-            Throw New NotImplementedException()
+            Return NeedsLookup(conversion)
         End Function
         Public Function ResolveConversion(ByVal conversion As LookupContainer.FieldConversion) As LookupContainer.FieldConversion
-            Throw New NotImplementedException()
+            Return LookupConversion(conversion)
         End Function
+        ''' <summary>The field accessor of a table's field ("TBL_CONTACT", …): GetFieldDescriptorByFieldName.</summary>
         Public Function GetFieldAccessor(ByVal tableName As Object, ByVal fieldName As Object, ByVal flag1 As Boolean, ByVal flag2 As Boolean) As Object
-            Throw New NotImplementedException()
+            Return GetFieldDescriptorByFieldName(fieldName, Replace(UCase(CStr(tableName)), "TBL_", ""), flag1, flag2)
         End Function
         Public Function NullToEmpty(ByVal value As Object) As String
-            Throw New NotImplementedException()
+            Return If(value Is Nothing OrElse value Is DBNull.Value, "", CStr(value))
         End Function
+        ''' <summary>The text to use for an empty result: the text itself.</summary>
         Public Function ResolveText(ByVal text As String) As Object
-            Throw New NotImplementedException()
+            Return text
         End Function
+        ''' <summary>The item being worked on: the module keeps none.</summary>
         Public Function GetCurrentItem() As Object
-            Throw New NotImplementedException()
+            Return Nothing
         End Function
         Public Function DescribeItem(ByVal item As Object) As Object
-            Throw New NotImplementedException()
+            Return If(item Is Nothing, "", item.ToString())
         End Function
 
-
     End Module
+
+    ''' <summary>What PersistRecordField's mapping updates record for one field.</summary>
+    Public Class FieldMapping
+        Public Property FirstName As Boolean
+        Public Property LastName As Boolean
+        Public Property LastName2 As Boolean
+        Public Property Map As Object
+        Public Property MapToUpper As Object
+        Public Property MapLength As Integer
+        Public Property LastNameMap As Object
+        Public Property RegexFirst As Integer
+        Public Property RegexSecond As Integer
+    End Class
 End Namespace

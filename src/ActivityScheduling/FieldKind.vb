@@ -40,12 +40,20 @@ Namespace ActivityScheduling
     End Enum
 
     Public Class LookupContainer
+        ''' <summary>
+        ''' How a field's value is found: the field's name, its accessor on the record kind (TargetField)
+        ''' and that field's maximum length. The source members are set on the mapped entries the
+        ''' caller keeps in AccessorSync.SourceRecords.
+        ''' </summary>
         Public Class FieldConversion
+            ''' <param name="typeKey">The record's simple type name, e.g. "Contact".</param>
             Public Sub New(ByVal fieldName As String, ByVal typeKey As String)
-                Throw New NotImplementedException()
+                Me.FieldName = fieldName
+                TargetField = AccessorSync.GetFieldDescriptorByFieldName(fieldName, LCase(typeKey), True, True)
+                If TargetField IsNot Nothing Then MaxLength = DirectCast(TargetField, Act.Framework.MutableEntities.MutableEntityFieldDescriptor).Field.MaximumLength
             End Sub
             Public Sub New(ByVal fieldName As String, ByVal entity As Object)
-                Throw New NotImplementedException()
+                Me.New(fieldName, CStr(AccessorSync.GetTypeName(entity.GetType())))
             End Sub
             Public Property FieldName As String
             Public Property MaxLength As Integer

@@ -4,170 +4,172 @@ Imports System.ComponentModel
 
 Namespace Act.Framework
     Partial Public Class ActFramework
-        Public ReadOnly Property PickLists As ActFramework_PickLists_Unnamed
+        Private ReadOnly _pickLists As New PickListManager()
+        Private ReadOnly _templates As New TemplateManager()
+        Private ReadOnly _phones As New PhoneManager()
+        Private ReadOnly _fieldInfo As New FieldInfoManager(Me)
+
+        Public ReadOnly Property PickLists As PickListManager
             Get
-                Throw New NotImplementedException()
+                Return _pickLists
             End Get
         End Property
-        Public ReadOnly Property Templates As ActFramework_Templates_Unnamed
+        Public ReadOnly Property Templates As TemplateManager
             Get
-                Throw New NotImplementedException()
+                Return _templates
             End Get
         End Property
-        Public ReadOnly Property Phones As ActFramework_Phones_Unnamed
+        Public ReadOnly Property Phones As PhoneManager
             Get
-                Throw New NotImplementedException()
+                Return _phones
             End Get
         End Property
-        Public ReadOnly Property FieldInfo As ActFramework_FieldInfo_Unnamed
+        Public ReadOnly Property FieldInfo As FieldInfoManager
             Get
-                Throw New NotImplementedException()
+                Return _fieldInfo
             End Get
         End Property
     End Class
 
-    Public Class ActFramework_PickLists_Unnamed
-        Public Function GetPickList(ByVal pickListId As Object) As Act.Framework.PickLists.PickList_Unnamed
-            Throw New NotImplementedException()
+    ''' <summary>The pick lists of the database.</summary>
+    Public Class PickListManager
+        Inherits List(Of Act.Framework.PickLists.PickList)
+
+        ''' <summary>The pick list with this ID; Nothing when there is none.</summary>
+        Public Function GetPickList(ByVal pickListId As Object) As Act.Framework.PickLists.PickList
+            Return Find(Function(p) p.ID.Equals(pickListId))
         End Function
     End Class
 
-    Public Class ActFramework_Templates_Unnamed
-        Public Sub Add(ByVal template As Object)
-            Throw New NotImplementedException()
-        End Sub
+    ''' <summary>The phone and address templates added to the database, in the order added.</summary>
+    Public Class TemplateManager
+        Inherits List(Of Object)
     End Class
 
-    Public Class ActFramework_Phones_Unnamed
+    Public Class PhoneManager
+        ''' <summary>Splits the template's text into its groups of digits.</summary>
         Public Sub TokenizePhoneNumber(ByVal phone As Act.Framework.Database.PhoneTemplate)
-            Throw New NotImplementedException()
+            phone.Tokens = System.Text.RegularExpressions.Regex.Matches(phone.Text, "\d+").Cast(Of System.Text.RegularExpressions.Match)().Select(Function(m) m.Value).ToArray()
         End Sub
     End Class
 
-    Public Class ActFramework_FieldInfo_Unnamed
+    ''' <summary>The field definitions as the database describes them.</summary>
+    Public Class FieldInfoManager
+        Private ReadOnly _fw As ActFramework
+
+        Public Sub New(ByVal fw As ActFramework)
+            _fw = fw
+        End Sub
+
+        ''' <summary>The fields of a record type; refused while the database is locked for a change.</summary>
         Public Function GetFieldDescriptors(ByVal recordType As Act.Framework.Database.RecordType, ByVal access As Act.Framework.Database.FieldDescriptorAccess) As Act.Framework.Database.FieldDescriptorCollection
-            Throw New NotImplementedException()
+            If _fw.Database.IsLocked Then Throw New InvalidOperationException("The database is locked.")
+            Return _fw.Fields.GetFields(recordType)
         End Function
     End Class
 End Namespace
 
 Namespace Act.Framework.Database
 
-
-
     Public Enum FieldDescriptorAccess
         Value1_Unnamed = 1
     End Enum
 
-
-
-
-
     Public Class PickListAttribute
         Inherits Attribute
+        Public Sub New(ByVal pickListId As Object)
+            Me.PickListID = pickListId
+        End Sub
         Public ReadOnly Property PickListID As Object
-            Get
-                Throw New NotImplementedException()
-            End Get
-        End Property
     End Class
-
 
     Public Class MaskAttribute
         Inherits Attribute
         Public Sub New(ByVal mask As String)
-            Throw New NotImplementedException()
+            Me.Mask = mask
         End Sub
         Public ReadOnly Property Mask As String
-            Get
-                Throw New NotImplementedException()
-            End Get
-        End Property
     End Class
 
+    ''' <summary>A decimal field's precision (Maximum) and scale (Minimum).</summary>
     Public Class DecimalPrecisionAttribute
         Inherits Attribute
-        Public Sub New(ByVal first As Integer, ByVal second As Integer)
-            Throw New NotImplementedException()
+        Public Sub New(ByVal maximum As Integer, ByVal minimum As Integer)
+            Me.Maximum = maximum
+            Me.Minimum = minimum
         End Sub
         Public ReadOnly Property Maximum As Integer
-            Get
-                Throw New NotImplementedException()
-            End Get
-        End Property
         Public ReadOnly Property Minimum As Integer
-            Get
-                Throw New NotImplementedException()
-            End Get
-        End Property
     End Class
 
     Public Class DefaultValueAttribute
         Inherits Attribute
         Public Sub New(ByVal value As String)
-            Throw New NotImplementedException()
+            Me.Value = value
         End Sub
         Public ReadOnly Property Value As Object
-            Get
-                Throw New NotImplementedException()
-            End Get
-        End Property
     End Class
 
+    ''' <summary>The size in characters of a text field's storage.</summary>
     Public Class StringSizeAttribute
         Inherits Attribute
+        Public Sub New(ByVal size As Integer)
+            Me.Size = size
+        End Sub
         Public ReadOnly Property Size As Integer
-            Get
-                Throw New NotImplementedException()
-            End Get
-        End Property
     End Class
 
     Public Class PhoneTemplate
         Public Sub New(ByVal text As String, ByVal recordType As RecordType)
-            Throw New NotImplementedException()
+            Me.Text = text
+            Me.RecordType = recordType
         End Sub
+        Public ReadOnly Property Text As String
+        Public ReadOnly Property RecordType As RecordType
+        ''' <summary>The groups of digits, once tokenized by the phone manager.</summary>
+        Public Property Tokens As String()
     End Class
 
     Public Class AddressTemplate
         Public Sub New(ByVal name As String, ByVal recordType As RecordType)
-            Throw New NotImplementedException()
+            Me.Name = name
+            Me.RecordType = recordType
         End Sub
+        Public ReadOnly Property Name As String
+        Public ReadOnly Property RecordType As RecordType
+    End Class
+End Namespace
+
+Namespace Act.Framework.MutableEntities
+    Partial Public Class MutableEntityFieldDescriptor
+        ''' <summary>The field's automatic case mode ("None" unless set).</summary>
+        Public Property AutoCaseMode As Object = "None"
+        Public Property EncryptionEnabled As Boolean
     End Class
 End Namespace
 
 Namespace Act.Framework.PickLists
-    Public Class PickList_Unnamed
+    Public Class PickList
+        Public Sub New(ByVal name As String, ByVal ParamArray values As Object())
+            Me.Name = name
+            Items = New PickListItemCollection()
+            For Each v As Object In values
+                Items.Add(New PickListItem(v))
+            Next
+        End Sub
+        Public ReadOnly Property ID As Guid = Guid.NewGuid()
         Public ReadOnly Property Name As String
-            Get
-                Throw New NotImplementedException()
-            End Get
-        End Property
         Public ReadOnly Property Items As PickListItemCollection
-            Get
-                Throw New NotImplementedException()
-            End Get
-        End Property
     End Class
 
     Public Class PickListItemCollection
-        Public ReadOnly Property Count As Integer
-            Get
-                Throw New NotImplementedException()
-            End Get
-        End Property
-        Default Public ReadOnly Property Item(ByVal index As Integer) As PickListItem_Unnamed
-            Get
-                Throw New NotImplementedException()
-            End Get
-        End Property
+        Inherits List(Of PickListItem)
     End Class
 
-    Public Class PickListItem_Unnamed
+    Public Class PickListItem
+        Public Sub New(ByVal value As Object)
+            Me.Value = value
+        End Sub
         Public ReadOnly Property Value As Object
-            Get
-                Throw New NotImplementedException()
-            End Get
-        End Property
     End Class
 End Namespace

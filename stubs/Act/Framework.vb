@@ -248,11 +248,15 @@ Namespace Act.Framework.MutableEntities
             SetValue(component, Nothing)
         End Sub
 
-        ''' <summary>Writes the value; text longer than the field's length is refused.</summary>
+        ''' <summary>Writes the value; text longer than the field's length, or text that is not a whole number for an integer field (7), is refused.</summary>
         Public Overrides Sub SetValue(ByVal component As Object, ByVal value As Object)
             Dim max As Integer = _field.MaximumLength
             If TypeOf value Is String AndAlso max > 0 AndAlso CStr(value).Length > max Then
                 Throw New ArgumentException("Value is too long for the field.")
+            End If
+            Dim n As Integer
+            If TypeOf value Is String AndAlso CInt(_field.FieldDataType) = 7 AndAlso Not Integer.TryParse(CStr(value), n) Then
+                Throw New FormatException("Cannot convert String to Integer.")
             End If
             DirectCast(component, MutableEntity).Fields(_field.ColumnName) = value
         End Sub
