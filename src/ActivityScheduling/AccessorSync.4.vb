@@ -153,8 +153,8 @@ Partial Module AccessorSync
             values.LastModified = "01/01/1900"
         End If
 
-        ' Name is not gated on dates. It is replaced whenever it differs from CStr(target).
-        If Trim(values.Name) <> "" And CStr(target) <> values.Name Then
+        ' Name is not gated on dates. It is replaced whenever it differs from target.ToString.
+        If Trim(values.Name) <> "" And target.ToString <> values.Name Then
             ApplyUpdate(target, "Name", values.Name, False, False, False)
         End If
 
