@@ -177,6 +177,25 @@ Public Class RecordTests
         Xunit.Assert.Equal("Staff,Suppliers", Names(found))
     End Sub
 
+    Private Function Activity(ByVal regarding As String, ByVal start As Date, ByVal minutes As Integer) As Act.Framework.Activities.Activity
+        Return Saved(New Act.Framework.Activities.Activity(fw) With {.Regarding = regarding, .StartDateTime = start, .EndDateTime = start.AddMinutes(minutes)})
+    End Function
+
+    Private Shared Function Regards(ByVal list As Act.Framework.Activities.ActivityList) As String
+        Return String.Join(",", Enumerable.Range(0, list.Count).Select(Function(i) list(i).Regarding))
+    End Function
+
+    <Xunit.Fact>
+    Public Sub QueryActivitiesGivesTheWindowsOpenActivitiesInStartOrder()
+        Dim nine As Date = #6/10/2025 9:00:00 AM#
+        Activity("Lunch", nine.AddHours(3), 60)
+        Activity("Done", nine.AddHours(1), 60).Fields("40") = 2
+        Activity("Call", nine.AddHours(2), 30)
+        Activity("Tomorrow", nine.AddDays(1), 30)
+
+        Xunit.Assert.Equal("Call,Lunch", Regards(ActivityScheduling.AccessorSync.QueryActivities(nine, nine.AddHours(8))))
+    End Sub
+
     <Xunit.Fact>
     Public Sub MatchOpportunitiesComparesThroughResolveFieldValue()
         Saved(New Act.Framework.Opportunities.Opportunity(fw))
@@ -270,5 +289,16 @@ Public Class RecordTests
 
         Xunit.Assert.Equal(fw.GetRecords(Of Act.Framework.Opportunities.Opportunity)(), ActivityScheduling.AccessorSync.MatchOpportunities(Nothing, New Object() {"x"}))
         Xunit.Assert.Equal(2, ActivityScheduling.AccessorSync.MatchOpportunities(New Object() {"Name"}, Nothing).Length)
+    End Sub
+
+    <Xunit.Fact>
+    Public Sub QueryActivitiesKeepsActivitiesTouchingTheWindowEdges()
+        Dim nine As Date = #6/10/2025 9:00:00 AM#
+        Activity("After", nine.AddHours(8), 60)
+        Activity("Before", nine.AddHours(-1), 60)
+        Activity("Too early", nine.AddHours(-2), 59)
+        Activity("Too late", nine.AddHours(8).AddMinutes(1), 60)
+
+        Xunit.Assert.Equal("Before,After", Regards(ActivityScheduling.AccessorSync.QueryActivities(nine, nine.AddHours(8))))
     End Sub
 End Class

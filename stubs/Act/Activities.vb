@@ -145,8 +145,10 @@ Namespace Act.Framework
             Return _priorities.FirstOrDefault(Function(p) String.Equals(p.Name, priorityName, StringComparison.OrdinalIgnoreCase))
         End Function
 
+        ''' <summary>The saved activities that overlap the window (ends included) and pass every filter, in the sort's order.</summary>
         Public Function GetActivities(ByVal sort As Act.Framework.Activities.ActivitySortCriteria, ByVal filters As Act.Framework.Activities.ActivityInFilterCriteria(), ByVal fromDate As Date, ByVal toDate As Date) As Act.Framework.Activities.ActivityList
-            Throw New NotImplementedException()
+            Dim found = _fw.GetRecords(Of Act.Framework.Activities.Activity)().Where(Function(a) a.EndDateTime >= fromDate AndAlso a.StartDateTime <= toDate AndAlso filters.All(Function(f) f.Passes(a)))
+            Return New Act.Framework.Activities.ActivityList(found.ToArray(), sort.Descriptor, sort.Direction)
         End Function
     End Class
 End Namespace
@@ -314,36 +316,64 @@ Namespace Act.Framework.Activities
         Value46_Unnamed = 46
     End Enum
 
+    ''' <summary>An activity field by number: 46 is the start (StartDateTime); the others are read from the activity's Fields under their number.</summary>
     Public Class ActivityFieldDescriptor
         Public Sub New(ByVal field As ActivityField)
-            Throw New NotImplementedException()
+            Me.Field = field
         End Sub
+
+        Public ReadOnly Property Field As ActivityField
+
+        Public Function GetValue(ByVal activity As Activity) As Object
+            If CInt(Field) = 46 Then Return activity.StartDateTime
+            Return activity.Fields(CInt(Field).ToString())
+        End Function
     End Class
 
     Public Class ActivitySortCriteria
         Public Sub New(ByVal descriptor As ActivityFieldDescriptor, ByVal direction As ListSortDirection)
-            Throw New NotImplementedException()
+            Me.Descriptor = descriptor
+            Me.Direction = direction
         End Sub
+
+        Public ReadOnly Property Descriptor As ActivityFieldDescriptor
+        Public ReadOnly Property Direction As ListSortDirection
     End Class
 
+    ''' <summary>Keeps the activities whose field value is one of the values (an unset field reads as 0).</summary>
     Public Class ActivityInFilterCriteria
+        Private ReadOnly _descriptor As ActivityFieldDescriptor
+        Private ReadOnly _values As Array
+
         Public Sub New(ByVal descriptor As ActivityFieldDescriptor, ByVal values As Array)
-            Throw New NotImplementedException()
+            _descriptor = descriptor
+            _values = values
         End Sub
+
+        Public Function Passes(ByVal activity As Activity) As Boolean
+            Dim value As Object = _descriptor.GetValue(activity)
+            Return _values.Cast(Of Object)().Any(Function(v) CBool(value = v))
+        End Function
     End Class
 
+    ''' <summary>Activities ordered on the sort field (blank entries first).</summary>
     Public Class ActivityList
+        Private ReadOnly _items As List(Of Activity)
+
         Public Sub New(ByVal activities As Activity(), ByVal sortDescriptor As ActivityFieldDescriptor, ByVal direction As ListSortDirection)
-            Throw New NotImplementedException()
+            Dim key As Func(Of Activity, Object) = Function(a) If(a Is Nothing, Nothing, sortDescriptor.GetValue(a))
+            _items = If(direction = ListSortDirection.Descending, activities.OrderByDescending(key, Comparer(Of Object).Default), activities.OrderBy(key, Comparer(Of Object).Default)).ToList()
         End Sub
+
         Public ReadOnly Property Count As Integer
             Get
-                Throw New NotImplementedException()
+                Return _items.Count
             End Get
         End Property
+
         Default Public ReadOnly Property Item(ByVal index As Integer) As Activity
             Get
-                Throw New NotImplementedException()
+                Return _items(index)
             End Get
         End Property
     End Class
