@@ -46,8 +46,12 @@ Namespace App.Reporting
 
     Public MustInherit Class FormatterBase
         Public MustOverride Function FormatMessage(ByVal e As ErrorContext) As String
+        ''' <summary>
+        ''' The width of a ruled line: room for the fixed text and the entry's own texts, so every
+        ''' dash run of the block fits.
+        ''' </summary>
         Protected Function GetLineWidth(ByVal text As String, ByVal e As ErrorContext) As Integer
-            Throw New NotImplementedException()
+            Return 120 + Len(text) + 2 * Len(e.Source.ToString()) + Len(e.Message) + Len(CStr(e.Code))
         End Function
     End Class
 End Namespace
