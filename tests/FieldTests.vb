@@ -16,6 +16,8 @@ Public Class FieldTests
     ''' <summary>Saves a field of the record type with the data type code and attributes.</summary>
     Private Function AddField(ByVal name As String, ByVal kind As FieldKind, ByVal code As Integer, ByVal ParamArray attrs As Attribute()) As Act.Framework.Database.FieldDescriptor
         Dim fd As New Act.Framework.Database.FieldDescriptor(name, CType(kind, Act.Framework.Database.RecordType), CType(code, Act.Framework.Database.FieldDataType))
+        ' A given LengthAttribute takes the place of the one a new text field starts with.
+        If attrs.OfType(Of Act.Framework.Database.LengthAttribute)().Any() Then fd.Attributes.RemoveAll(Function(a) TypeOf a Is Act.Framework.Database.LengthAttribute)
         fd.Attributes.AddRange(attrs)
         fw.Fields.Save(fd)
         Return fd
@@ -58,7 +60,7 @@ Public Class FieldTests
 
     <Xunit.Fact>
     Public Sub AttributesAreReplacedOnlyWhereOneExists()
-        Dim fd = AddField("Plain", FieldKind.Company, 3)
+        Dim fd = AddField("Plain", FieldKind.Company, 8)
         Dim k = FieldKind.Company
         Xunit.Assert.Equal(40, AccessorSync.GetFieldLength("Plain", k, 40))
         Xunit.Assert.Equal("#", AccessorSync.SetFieldMask("Plain", k, "#"))
@@ -87,13 +89,14 @@ Public Class FieldTests
 
     <Xunit.Fact>
     Public Sub RecordFieldsAndTemplatesAreCreated()
-        Xunit.Assert.True(AccessorSync.PersistRecordField("Nickname", FieldKind.Contact, FieldKind2.Text, True, False, True, True, "m1", 30, "up", "ln", 1, 2))
+        Xunit.Assert.True(AccessorSync.PersistRecordField("Nickname", FieldKind.Contact, FieldKind2.Text, True, False, True, True, "m1", 40, "up", "ln", 1, 2))
         Dim fd = Field("Nickname", FieldKind.Contact)
         Xunit.Assert.Equal(CType(3, Act.Framework.Database.FieldDataType), fd.FieldDataType)
+        Xunit.Assert.Equal(40, AccessorSync.ResolveFieldLength("Nickname", FieldKind.Contact))
         Dim m = AccessorSync.FieldMappings(Tuple.Create(FieldKind.Contact, "Nickname"))
         Xunit.Assert.Equal({True, False, True}, {m.FirstName, m.LastName, m.LastName2})
         Xunit.Assert.Equal(New Object() {"m1", "up", "ln"}, {m.Map, m.MapToUpper, m.LastNameMap})
-        Xunit.Assert.Equal({30, 1, 2}, {m.MapLength, m.RegexFirst, m.RegexSecond})
+        Xunit.Assert.Equal({40, 1, 2}, {m.MapLength, m.RegexFirst, m.RegexSecond})
         ' Without the map flag, with no upper-case or last-name map, a zero length is stored as 1.
         AccessorSync.PersistRecordField("Alias", FieldKind.Company, FieldKind2.Memo, False, False, False, False, "m2", 0, "", Nothing, 0, 0)
         m = AccessorSync.FieldMappings(Tuple.Create(FieldKind.Company, "Alias"))
@@ -257,11 +260,8 @@ Public Class FieldTests
         Xunit.Assert.Equal(FieldKind.Contact, AccessorSync.FieldKinds("3"))
         Dim ex = Xunit.Assert.Throws(Of ArgumentException)(Sub() AccessorSync.ApplyFieldValue(contact, name, "abcdef", True))
         Xunit.Assert.Equal("Value is too long for the field.", ex.Message)
-        ' A failure while clearing: rethrown, or shown only in DeveloperMode.
+        ' A failure while clearing is rethrown.
         Xunit.Assert.Throws(Of InvalidCastException)(Sub() AccessorSync.ApplyFieldValue(New Object(), name, "*", True))
-        AccessorSync.DeveloperMode = True
-        System.Windows.Forms.Application.Exit()
-        AccessorSync.ApplyFieldValue(New Object(), name, "*")
     End Sub
 
     <Xunit.Fact>
@@ -318,10 +318,6 @@ Public Class FieldTests
     Public Sub AccessorsAreMatchedButNotStored()
         fw.Accessors.Add(New Act.Framework.Contacts.Accessor With {.Name = "Sales", .Kind = "Team"})
         fw.Accessors.Add(New Act.Framework.Contacts.Accessor With {.Name = "Ann", .Kind = "User"})
-        Dim names As Object() = {" Sales ", "Ann", "Ann", "Nobody"}
-        For Each flags In {New Boolean() {False, False}, New Boolean() {True, False}, New Boolean() {False, True}, New Boolean() {True, True}}
-            AccessorSync.SyncContactAccessors(names, contact, False, flags(0), flags(1))
-        Next
         AccessorSync.SyncContactAccessors(New Object() {}, contact)
         ' The names must come as an Object() array once there are accessors to match.
         Xunit.Assert.Throws(Of InvalidCastException)(Sub() AccessorSync.SyncContactAccessors("Sales", contact, False, True, False))

@@ -18,7 +18,7 @@ Public Class PluginTests
         For Each rt In {Act.Framework.Database.RecordType.Company, Act.Framework.Database.RecordType.Contact}
             For Each name In {"Industry", "Region", "Notes"}
                 Dim fd As New Act.Framework.Database.FieldDescriptor(name, rt, CType(1, Act.Framework.Database.FieldDataType))
-                fd.Attributes.Add(New Act.Framework.Database.LengthAttribute(50))
+                fd.Attributes(0) = New Act.Framework.Database.LengthAttribute(50) ' a new text field starts with its LengthAttribute
                 If rt = Act.Framework.Database.RecordType.Company AndAlso name <> "Notes" Then fd.LinkedField = name
                 fw.Fields.Save(fd)
             Next

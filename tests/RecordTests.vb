@@ -10,7 +10,7 @@ Public Class RecordTests
 
     Private Function Field(ByVal name As String, ByVal kind As Act.Framework.Database.RecordType, ByVal type As Integer, Optional ByVal length As Integer = 0, Optional ByVal display As String = Nothing) As Act.Framework.Database.FieldDescriptor
         Dim fd As New Act.Framework.Database.FieldDescriptor(name, kind, CType(type, Act.Framework.Database.FieldDataType))
-        If length > 0 Then fd.Attributes.Add(New Act.Framework.Database.LengthAttribute(length))
+        If length > 0 Then fd.Attributes.RemoveAll(Function(a) TypeOf a Is Act.Framework.Database.LengthAttribute) : fd.Attributes.Add(New Act.Framework.Database.LengthAttribute(length))
         If display IsNot Nothing Then fd.DisplayName = display
         fw.Fields.Save(fd)
         Return fd
@@ -148,6 +148,15 @@ Public Class RecordTests
 
         Xunit.Assert.Equal("Cy,Bob", Names(found))
         Xunit.Assert.Equal(Act.Framework.Lookups.ValueEnum.False, values(2))
+    End Sub
+
+    <Xunit.Fact>
+    Public Sub ACriterionWithoutADescriptorGetsItsOwnColumn()
+        ThreeContacts()
+        Dim fields As Object() = {"City", "Nickname"}
+        Xunit.Assert.Equal("Ann,Cy", Names(ActivityScheduling.AccessorSync.FindContacts(fields, New Object() {"Rome", ""}, New Object() {0, 0}, New Object() {0, 0}, New Object() {0, 0}, New Object() {0, 0})))
+        Dim crit = ActivityScheduling.AccessorSync.BuildCriteria(fields, New Object() {"Rome", ""}, New Object() {0, 0}, New Object() {0, 0}, New Object() {0, 0}, New Object() {0, 0})
+        Xunit.Assert.Equal("Nickname", crit(1).Column.ColumnName)
     End Sub
 
     <Xunit.Fact>
@@ -300,5 +309,6 @@ Public Class RecordTests
         Activity("Too late", nine.AddHours(8).AddMinutes(1), 60)
 
         Xunit.Assert.Equal("Before,After", Regards(ActivityScheduling.AccessorSync.QueryActivities(nine, nine.AddHours(8))))
+        Xunit.Assert.Equal(0, ActivityScheduling.AccessorSync.QueryActivities(nine.AddDays(5), nine.AddDays(6)).Count)
     End Sub
 End Class

@@ -48,6 +48,7 @@ Partial Friend Module AccessorSync
 				Dim index As Int32 = 0
 				For index = 0 To fieldNames.Length - 1
 					progress = String.Concat("Building Criteria:", fieldNames(index))
+					column = Nothing
 
 					If Convert.ToString(fieldNames(index)) = "" Then
 						Return Nothing
@@ -263,6 +264,7 @@ Partial Friend Module AccessorSync
 			Dim index As Int32 = 0
 			For index = 0 To fieldNames.Length - 1
 				progress = "Building Criteria:" & fieldNames(index)
+				column = Nothing
 
 				If Convert.ToString(fieldNames(index)) = "" Then
 					Return Nothing

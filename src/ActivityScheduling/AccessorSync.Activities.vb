@@ -225,14 +225,14 @@ Namespace ActivityScheduling
         ''' </summary>
         Public Function CreateActivityRecord(ByVal contactIds As Object, ByVal regardingIds As Object, ByVal userIds As Object,
                                              ByVal startDate As DateTime, ByVal dueDate As DateTime, ByVal subject As Object,
-                                             ByVal notes As Object, ByVal flag8 As Boolean, ByVal flag9 As Boolean, ByVal count10 As Integer,
+                                             ByVal notes As Object, ByVal foNoSkipWeekend As Boolean, ByVal foNextDays As Boolean, ByVal foCount As Integer,
                                              ByVal attachFileName As String, ByVal followupSubject As String,
                                              ByVal activityDelegate As String, ByVal useLastConnectedPC As Boolean,
                                              ByVal followupNotes As String, ByVal priority As String,
                                              ByVal grantorDelegate As Act.Framework.Users.User, ByVal grantor As Act.Framework.Users.User,
                                              ByVal opportunityList As Act.Framework.Opportunities.OpportunityList,
                                              ByVal attachFromAttachmentIdWithFileName As String) As Act.Framework.Activities.Activity
-            If Not TryCreateActivity(contactIds, regardingIds, userIds, startDate, dueDate, subject, notes, flag8, flag9, count10,
+            If Not TryCreateActivity(contactIds, regardingIds, userIds, startDate, dueDate, subject, notes, foNoSkipWeekend, foNextDays, foCount,
                                      attachFileName, followupSubject, activityDelegate, useLastConnectedPC, followupNotes, priority,
                                      grantorDelegate, grantor, opportunityList, attachFromAttachmentIdWithFileName) Then Return Nothing
             Return _lastSavedTemplate

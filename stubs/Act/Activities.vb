@@ -360,9 +360,11 @@ Namespace Act.Framework.Activities
     Public Class ActivityList
         Private ReadOnly _items As List(Of Activity)
 
+        ''' <summary>The activities in the descriptor's order; Nothing entries are left out.</summary>
         Public Sub New(ByVal activities As Activity(), ByVal sortDescriptor As ActivityFieldDescriptor, ByVal direction As ListSortDirection)
-            Dim key As Func(Of Activity, Object) = Function(a) If(a Is Nothing, Nothing, sortDescriptor.GetValue(a))
-            _items = If(direction = ListSortDirection.Descending, activities.OrderByDescending(key, Comparer(Of Object).Default), activities.OrderBy(key, Comparer(Of Object).Default)).ToList()
+            Dim key As Func(Of Activity, Object) = Function(a) sortDescriptor.GetValue(a)
+            Dim present = activities.Where(Function(a) a IsNot Nothing)
+            _items = If(direction = ListSortDirection.Descending, present.OrderByDescending(key, Comparer(Of Object).Default), present.OrderBy(key, Comparer(Of Object).Default)).ToList()
         End Sub
 
         Public ReadOnly Property Count As Integer

@@ -293,11 +293,16 @@ Namespace Act.Framework.Database
     Partial Public Class FieldDescriptor
         Private ReadOnly _attributes As New List(Of Attribute)
 
+        ''' <summary>The data type codes the plug-in reads and clears as text.</summary>
+        Private Shared ReadOnly TextTypes As Integer() = {1, 2, 3, 4, 5, 6, 16, 17}
+
+        ''' <summary>A new field; one of a text data type starts with a LengthAttribute (maximum 0: no limit).</summary>
         Public Sub New(ByVal name As String, ByVal recordType As RecordType, ByVal dataType As FieldDataType)
             Me.Name = name
             Me.DisplayName = name
             Me.RecordType = recordType
             Me.FieldDataType = dataType
+            If TextTypes.Contains(CInt(dataType)) Then _attributes.Add(New LengthAttribute(0))
         End Sub
 
         Public ReadOnly Property Name As String
