@@ -10,7 +10,10 @@ Public Class RecordTests
 
     Private Function Field(ByVal name As String, ByVal kind As Act.Framework.Database.RecordType, ByVal type As Integer, Optional ByVal length As Integer = 0, Optional ByVal display As String = Nothing) As Act.Framework.Database.FieldDescriptor
         Dim fd As New Act.Framework.Database.FieldDescriptor(name, kind, CType(type, Act.Framework.Database.FieldDataType))
-        If length > 0 Then fd.Attributes.RemoveAll(Function(a) TypeOf a Is Act.Framework.Database.LengthAttribute) : fd.Attributes.Add(New Act.Framework.Database.LengthAttribute(length))
+        If length > 0 Then
+            fd.Attributes.RemoveAll(Function(a) TypeOf a Is Act.Framework.Database.LengthAttribute)
+            fd.Attributes.Add(New Act.Framework.Database.LengthAttribute(length))
+        End If
         If display IsNot Nothing Then fd.DisplayName = display
         fw.Fields.Save(fd)
         Return fd
