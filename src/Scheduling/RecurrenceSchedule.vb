@@ -165,8 +165,9 @@ Namespace Scheduling
                 ' Steps forward from the anchor date in whole intervals until it reaches or passes
                 ' today. The schedule is due only when a step lands exactly on today. Example:
                 ' anchor on the 1st with interval 3 is due on the 1st, 4th, 7th and so on. An
-                ' anchor after today never enters the loop and is not due.
-                Do While nextDate.Ticks < Now.Date.Ticks
+                ' anchor after today never enters the loop and is not due; an interval below 1 never
+                ' steps, so it is due on the anchor date alone.
+                Do While nextDate.Ticks < Now.Date.Ticks AndAlso Me._everyXDays > 0
 
                     nextDate = nextDate.AddDays(Me._everyXDays)
 
@@ -265,7 +266,7 @@ Namespace Scheduling
             todayNumber = current.Day
             lastDay = DateTime.DaysInMonth(Now.Year, Now.Month)
 
-            For dayNumber = todayNumber To lastDay
+            For dayNumber = todayNumber + 1 To lastDay
                 current = CDate(Now.Year & GetResourceString(6776) & Now.Month & GetResourceString(6776) & dayNumber)
                 If current.DayOfWeek = targetDay Then
                     foundLater = True
