@@ -57,14 +57,15 @@ Namespace CompanyContactUpdater
                 AddHandler DirectCast(ApplicationHost.GetApplicationInstance().ActFramework, ActFramework).Database.BeforeDatabaseLock, AddressOf OnDatabaseLock
 
             Catch ex As Exception
-                ' Logon errors are shown to the user, unlike the other handlers, which ignore
-                ' them.
+                ' Logon errors are shown to the user, as are the update command's; the other
+                ' handlers ignore them.
                 MessageBox.Show(ex.Message)
             End Try
         End Sub
 
         Private Sub OnBeforeLogoff(ByVal e As Object, ByVal o As EventArgs)
             RevokeCommand(MenuName)
+            RemoveHandler DirectCast(ApplicationHost.GetApplicationInstance().ActFramework, ActFramework).Database.BeforeDatabaseLock, AddressOf OnDatabaseLock
         End Sub
 
 #Region "User Interface"
@@ -119,8 +120,10 @@ Namespace CompanyContactUpdater
 
                 ' This is modal, so the menu action does not return until the dialog closes.
                 u.ShowDialog()
+                u.Dispose()
 
             Catch ex As Exception
+                MessageBox.Show(ex.Message)
             End Try
         End Sub
 

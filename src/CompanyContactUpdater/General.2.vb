@@ -7,7 +7,7 @@ Partial Public Module General
         Dim _returnValue As Boolean = False
 
         If TypeOf e Is DBNull Then
-            _returnValue = False
+            _returnValue = True
         ElseIf TypeOf e Is Boolean Then
             _returnValue = CBool(e)
         ElseIf e Is Nothing Then

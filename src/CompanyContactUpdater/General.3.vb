@@ -67,7 +67,7 @@ Partial Public Module General
                             ' parsing on to the text branches.
                             If intYear > 1900 And intYear < 2100 And intMonth > 0 And intMonth < 13 And intDay > 0 And intDay < 32 Then
                                 tmpDate = CDate(intYear & "/" & intMonth & "/" & intDay)
-                                Return tmpDate.ToLocalTime
+                                Return tmpDate
                             End If
 
                             intYear = CInt(Mid(s, 5, 4))
@@ -75,7 +75,7 @@ Partial Public Module General
                             intDay = CInt(Mid(s, 3, 2))
                             If intYear > 1900 And intYear < 2100 And intMonth > 0 And intMonth < 13 And intDay > 0 And intDay < 32 Then
                                 tmpDate = CDate(intYear & "/" & intMonth & "/" & intDay)
-                                Return tmpDate.ToLocalTime
+                                Return tmpDate
                             End If
 
                             intYear = CInt(Mid(s, 5, 4))
@@ -83,7 +83,7 @@ Partial Public Module General
                             intDay = CInt(Mid(s, 1, 2))
                             If intYear > 1900 And intYear < 2100 And intMonth > 0 And intMonth < 13 And intDay > 0 And intDay < 32 Then
                                 tmpDate = CDate(intYear & "/" & intMonth & "/" & intDay)
-                                Return tmpDate.ToLocalTime
+                                Return tmpDate
                             End If
 
                         ElseIf s.Count = 12 Then
@@ -117,10 +117,10 @@ Partial Public Module General
                 End Try
 
 
-                ' Tested before the "T" and "Z" branch because "GMT" itself contains a T. Any such
-                ' text yields today's date at midnight, not the stated time.
+                ' Tested before the "T" and "Z" branch because "GMT" itself contains a T. CDate
+                ' reads such text as UTC and gives the stated time in local time.
                 If s.Contains("GMT") Then
-                    Return Today
+                    Return CDate(s)
 
                 ElseIf s.Contains("T") And s.Contains("Z") Then
 

@@ -97,6 +97,8 @@ Partial Public Module General
 
             End Select
 
+        Finally
+            If response IsNot Nothing Then response.Close()
         End Try
 
         Return myData.ToArray
@@ -189,6 +191,8 @@ Partial Public Module General
 
             End Select
 
+        Finally
+            If response IsNot Nothing Then response.Close()
         End Try
 
         Return myData.ToArray
@@ -261,6 +265,8 @@ Partial Public Module General
 
             End Select
 
+        Finally
+            If dataStream IsNot Nothing Then dataStream.Close()
         End Try
 
     End Function
