@@ -167,8 +167,13 @@ Public Class FieldTests
         Xunit.Assert.Equal(20, AccessorSync.ResolveFieldLength("Region", FieldKind.Company))
         Xunit.Assert.Equal(30, AccessorSync.ResolveFieldLength("Subject", FieldKind.Activity))
         Xunit.Assert.Equal(0, AccessorSync.ResolveFieldLength("Unknown", FieldKind.Contact))
-        ' No length: the database query fallback fails here (no server) and gives 0.
+        ' No length: the database query fallback (its text hidden) fails and gives 0, and releases
+        ' the pool's one connection.
+        fw.ConnectionString = "Data Source=localhost," & Environment.GetEnvironmentVariable("TDS_STANDIN_PORT") & ";Initial Catalog=f;User ID=t;Password=t;Max Pool Size=1;Connect Timeout=2"
         Xunit.Assert.Equal(0, AccessorSync.ResolveFieldLength("Code", FieldKind.Contact))
+        Using c As New System.Data.SqlClient.SqlConnection(fw.ConnectionString)
+            c.Open()
+        End Using
         ' While the database is locked the descriptor lookup fails: contacts use their field
         ' accessors (by name, by display name, the string size), other kinds give 0.
         fw.Database.LockDatabase(Act.Framework.Database.DatabaseLockReason.None)
@@ -222,6 +227,7 @@ Public Class FieldTests
         Dim d = Function(code As Integer) Accessor(New Act.Framework.Database.FieldDescriptor("V", Act.Framework.Database.RecordType.Contact, CType(code, Act.Framework.Database.FieldDataType)))
         ' Dates 10, 12, 13: 1 Jan 1900 and years after 2200 are placeholders; 11 is not filtered.
         For Each code In {10, 12, 13}
+            Xunit.Assert.Null(AccessorSync.ConvertToFieldValue(d(code), Nothing))
             Xunit.Assert.Null(AccessorSync.ConvertToFieldValue(d(code), #1/1/1900#))
             Xunit.Assert.Null(AccessorSync.ConvertToFieldValue(d(code), #3/5/2201#))
             Xunit.Assert.Null(AccessorSync.ConvertToFieldValue(d(code), "abc"))
@@ -249,17 +255,17 @@ Public Class FieldTests
         ' numeric fallback writes the leading number; a mapped conversion cuts to its length.
         AccessorSync.ApplyFieldValue(contact, age, "12abc", True)
         Xunit.Assert.Equal(12, contact.Fields("Age"))
+        ' Too big for that fallback: with rethrow the caller hears of it.
+        Xunit.Assert.Throws(Of FormatException)(Sub() AccessorSync.ApplyFieldValue(contact, age, "99999999999", True))
         AccessorSync.SourceRecords = New LookupContainer.FieldConversion() {New LookupContainer.FieldConversion("7", "Contact") With {.MaxLength = 2}}
         AccessorSync.ApplyFieldValue(contact, age, "34abc", True)
         Xunit.Assert.Equal("34", contact.Fields("Age"))
-        ' Too long: the kind is registered and the write retried; the error reaches the caller
-        ' only with rethrow, and nothing is written.
+        ' Too long: the kind of the value is registered and the text cut to the field's length.
         Dim name = Accessor(AddField("Name", FieldKind.Contact, 3, New Act.Framework.Database.LengthAttribute(3)))
-        AccessorSync.ApplyFieldValue(contact, name, "abcdef")
-        Xunit.Assert.Null(contact.Fields("Name"))
-        Xunit.Assert.Equal(FieldKind.Contact, AccessorSync.FieldKinds("3"))
-        Dim ex = Xunit.Assert.Throws(Of ArgumentException)(Sub() AccessorSync.ApplyFieldValue(contact, name, "abcdef", True))
-        Xunit.Assert.Equal("Value is too long for the field.", ex.Message)
+        AccessorSync.SourceRecords = New LookupContainer.FieldConversion() {New LookupContainer.FieldConversion("3", "Contact") With {.MaxLength = 3}}
+        AccessorSync.ApplyFieldValue(contact, name, "abcdef", True)
+        Xunit.Assert.Equal("abc", contact.Fields("Name"))
+        Xunit.Assert.Equal(FieldKind.Text, AccessorSync.FieldKinds("3"))
         ' A failure while clearing is rethrown.
         Xunit.Assert.Throws(Of InvalidCastException)(Sub() AccessorSync.ApplyFieldValue(New Object(), name, "*", True))
     End Sub
@@ -270,13 +276,13 @@ Public Class FieldTests
         Dim note As Object = New Act.Framework.Notes.Note(fw)
         AccessorSync.AssignEntityValue(note, user)
         Xunit.Assert.Equal(user.ID, DirectCast(note, Act.Framework.Notes.Note).RecordManagerID)
-        ' The other Case labels are emptied: contacts and histories are left as they are.
+        ' The contact's Case label is emptied: contacts are left as they are.
         Dim c As Object = contact
         AccessorSync.AssignEntityValue(c, user)
         Xunit.Assert.Null(contact.RecordManager)
         Dim history As Object = New Act.Framework.Histories.History(fw)
         AccessorSync.AssignEntityValue(history, user)
-        Xunit.Assert.Equal(Guid.Empty, DirectCast(history, Act.Framework.Histories.History).RecordManagerID)
+        Xunit.Assert.Equal(user.ID, DirectCast(history, Act.Framework.Histories.History).RecordManagerID)
         Xunit.Assert.Throws(Of InvalidCastException)(Sub() AccessorSync.AssignEntityValue(note, "ann"))
     End Sub
 
@@ -288,9 +294,9 @@ Public Class FieldTests
         AccessorSync.ApplyUpdate(contact, "Phone", "555", False, False, False)
         AccessorSync.ApplyUpdate(contact, " ", "555", False, False, False)
         Xunit.Assert.Equal("old", contact.Fields("Phone"))
-        Dim ex = Xunit.Assert.Throws(Of Exception)(Sub() AccessorSync.ApplyUpdate(contact, Nothing, "555", False, False, False))
+        Dim ex = Xunit.Assert.Throws(Of Exception)(Sub() AccessorSync.ApplyUpdate(contact, Nothing, "555", False, True, False))
         Xunit.Assert.StartsWith("UpdateEntity failed at", ex.Message)
-        AccessorSync.ApplyUpdate(contact, Nothing, "555", False, True, False)
+        AccessorSync.ApplyUpdate(contact, Nothing, "555", False, False, False)
         ' ResolveFieldValue reads members named by hidden strings: Nothing, silently or after a message.
         Xunit.Assert.Null(AccessorSync.ResolveFieldValue(contact, "Phone", True))
         System.Windows.Forms.Application.Exit()

@@ -386,7 +386,7 @@ Partial Module AccessorSync
                     ApplyFieldValue(o, oContactField, vNewValue, bIgnoreEmptyValues)
             End Select
         Catch ex As Exception
-            If Not bThrowErrorIfFieldNotFound Then
+            If bThrowErrorIfFieldNotFound Then
                 Throw New Exception("UpdateEntity failed at " & sProgress & ": " & ex.ToString & vbCrLf & ex.StackTrace)
             End If
         End Try

@@ -185,10 +185,10 @@ Partial Module AccessorSync
                                     Catch ex3 As Exception
                                     End Try
                                 End If
+                                ' With rethrow True, a failure no numeric fallback handled reaches the
+                                ' caller. Otherwise it is shown only in DeveloperMode.
+                                If Not handled And rethrow Then Throw ex
                                 Try
-                                    ' Failures here are never rethrown, even when rethrow is True.
-                                    ' They are shown only in DeveloperMode, and only if no numeric
-                                    ' fallback succeeded.
                                     If Not handled And DeveloperMode Then
                                         MsgBox("There is an issue setting the value of the field " & o.GetField.ToString & " to {" & v & "}" & " because of an error: " & ex.Message, MsgBoxStyle.OkOnly)
                                     End If
@@ -197,10 +197,10 @@ Partial Module AccessorSync
                             End Try
                         Else
                             Try
-                                ' Picks the field kind from e's runtime type. A key not listed
+                                ' Picks the field kind from v's runtime type. A key not listed
                                 ' leaves kind at its default value. The field kind is registered
-                                ' first, then the write is retried.
-                                Dim typeKey As String = CStr(NormalizeKey(TypeKeyName(TypeKeyOf(e.GetType))))
+                                ' first, then the text cut to the field's length is written.
+                                Dim typeKey As String = CStr(NormalizeKey(TypeKeyName(TypeKeyOf(v.GetType))))
                                 Dim kind As FieldKind
                                 Select Case typeKey
                                     Case "String"
@@ -213,7 +213,9 @@ Partial Module AccessorSync
                                         kind = FieldKind.DateTime
                                 End Select
                                 RegisterFieldKind(o.GetField.ToString, kind, False)
-                                o.SetValue(e, v)
+                                Dim conv As LookupContainer.FieldConversion = New LookupContainer.FieldConversion(o.GetField.ToString, CStr(TypeKeyName(TypeKeyOf(e.GetType))))
+                                If NeedsLookup(conv) Then conv = LookupConversion(conv)
+                                o.SetValue(e, Mid(CStr(v), 1, conv.MaxLength))
                             Catch ex2 As Exception
                                 Throw ex2
                             End Try

@@ -35,8 +35,9 @@ Partial Friend Module AccessorSync
                 ElseIf e.FieldDataType = CType(10, Act.Framework.Database.FieldDataType) _
                      Or e.FieldDataType = CType(12, Act.Framework.Database.FieldDataType) _
                      Or e.FieldDataType = CType(13, Act.Framework.Database.FieldDataType) Then
-                    ' For types 10, 12 and 13, a value that CDate cannot parse returns Nothing
-                    ' here, so the later date checks only see parsable values.
+                    ' For types 10, 12 and 13, Nothing and a value that CDate cannot parse
+                    ' return Nothing here, so the later date checks only see parsable values.
+                    If o Is Nothing Then Return Nothing
                     Try
                         Dim testDate As Date = CDate(o)
                     Catch ex As Exception
@@ -189,7 +190,7 @@ Partial Friend Module AccessorSync
                 DirectCast(e, Group).RecordManager = user
             Case "Act.Framework.Notes.Note"
                 DirectCast(e, Note).RecordManagerID = user.ID
-            Case "Act.Framework.Entities.Entity"
+            Case "Act.Framework.Histories.History"
                 DirectCast(e, History).RecordManagerID = user.ID
             Case ""
                 opportunity = DirectCast(e, Opportunity)

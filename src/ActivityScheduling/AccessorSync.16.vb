@@ -88,6 +88,8 @@ Partial Friend Module AccessorSync
                     length = CInt(New SqlCommand("TEXT_1" & Replace(kindName, "TEXT_2", "TEXT_3") & "TEXT_4" & Replace(field, "TEXT_2", "TEXT_3") & "TEXT_2", conn).ExecuteScalar())
                     conn.Close()
                 Catch ex As Exception
+                Finally
+                    If conn IsNot Nothing Then conn.Close()
                 End Try
             End If
 
