@@ -147,6 +147,11 @@ Public Class ActivityTests
         Xunit.Assert.Equal(New Byte() {9}, IO.File.ReadAllBytes(stem & "_2.txt"))
         Xunit.Assert.EndsWith(IO.Path.GetFileName(stem) & "_2.txt", LastActivity().Attachment.FileName)
         Xunit.Assert.Equal("taken", IO.File.ReadAllText(stem & "_1.txt"))
+        ' A folder part in the name is dropped with its separator: the file stays in the temp folder.
+        Windows.Forms.Application.Exit() ' closes the message box a failure shows
+        Xunit.Assert.True(ActivityScheduling.AccessorSync.TryLogActivityWithAttachment(New List(Of Act.Framework.Contacts.Contact), t0, t0, "s", "l",
+            FileAttachment:=New Byte() {7}, Attachment:=IO.Path.GetFileName(stem) & "\a.txt"))
+        Xunit.Assert.Equal(New Byte() {7}, IO.File.ReadAllBytes(stem & "a.txt"))
     End Sub
 
     <Xunit.Fact>

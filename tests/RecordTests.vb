@@ -160,6 +160,10 @@ Public Class RecordTests
         Xunit.Assert.Equal("Ann,Cy", Names(ActivityScheduling.AccessorSync.FindContacts(fields, New Object() {"Rome", ""}, New Object() {0, 0}, New Object() {0, 0}, New Object() {0, 0}, New Object() {0, 0})))
         Dim crit = ActivityScheduling.AccessorSync.BuildCriteria(fields, New Object() {"Rome", ""}, New Object() {0, 0}, New Object() {0, 0}, New Object() {0, 0}, New Object() {0, 0})
         Xunit.Assert.Equal("Nickname", crit(1).Column.ColumnName)
+        ' A "UDV_" field that no criteria column matches gets no criterion, not the previous field's column.
+        fields = {"City", "UDV_None"}
+        Xunit.Assert.Equal("Ann,Cy", Names(ActivityScheduling.AccessorSync.FindContacts(fields, New Object() {"Rome", "x"}, New Object() {0, 0}, New Object() {0, 0}, New Object() {0, 0}, New Object() {0, 0})))
+        Xunit.Assert.Null(ActivityScheduling.AccessorSync.BuildCriteria(fields, New Object() {"Rome", "x"}, New Object() {0, 0}, New Object() {0, 0}, New Object() {0, 0}, New Object() {0, 0})(1))
     End Sub
 
     <Xunit.Fact>

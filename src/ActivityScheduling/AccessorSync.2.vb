@@ -78,10 +78,10 @@ Partial Module AccessorSync
             template.Color = AppointmentColor
 
             If FileAttachment IsNot Nothing Then
-                ' Strips characters Windows forbids in file names, but not the backslash. The
-                ' joined path can hold a doubled separator because GetTempPath already ends in
-                ' one, so "\\" is collapsed back to "\".
-                Dim newFileName As String = (Path.GetTempPath() & "\" & Attachment.Trim().Replace("/", "").Replace(":", "").Replace("*", "").Replace("?", "").Replace("""", "").Replace("<", "").Replace(">", "").Replace("|", "")).Replace("\\", "\")
+                ' Strips characters Windows forbids in file names, the backslash too, so the file
+                ' stays in the temp folder. The joined path can hold a doubled separator because
+                ' GetTempPath already ends in one, so "\\" is collapsed back to "\".
+                Dim newFileName As String = (Path.GetTempPath() & "\" & Attachment.Trim().Replace("\", "").Replace("/", "").Replace(":", "").Replace("*", "").Replace("?", "").Replace("""", "").Replace("<", "").Replace(">", "").Replace("|", "")).Replace("\\", "\")
                 ' The last four characters are taken as the extension, so "report.pdf" gives
                 ' "report" and ".pdf", and a clash becomes "report_1.pdf", "report_2.pdf" and so
                 ' on.

@@ -249,7 +249,7 @@ Partial Module AccessorSync
 
         Dim companies = CType(GetCompanyList(LookupCompanies(GetCompanyManager(GetDefaultConnection()), criteria), Nothing), CompanyList)
 
-        If companies IsNot Nothing And companies.Count > 0 Then
+        If companies IsNot Nothing AndAlso companies.Count > 0 Then
 
             ' When several companies share the rating, only the first one the lookup returns is
             ' used.

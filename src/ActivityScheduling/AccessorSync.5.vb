@@ -103,9 +103,9 @@ Namespace ActivityScheduling
           Catch ex As Exception
           End Try
 
-          ' With a positive PrimaryIndex, the value is cut to its first index characters. For
-          ' example, an index of 3 turns "Smithson" into "Smi".
-          If index > -1 Then
+          ' With a positive PrimaryIndex, a value other than Null is cut to its first index
+          ' characters. For example, an index of 3 turns "Smithson" into "Smi".
+          If index > -1 And Not TypeOf tmpValues Is ValueEnum Then
             crit(i) = New Criteria(CType(DirectCast(LogicalOperators, Byte())(i), LogicalOperator), DirectCast(GroupStarts, Byte())(i), DirectCast(GroupEnds, Byte())(i), critCol, CType(DirectCast(CompOp, Byte())(i), OperatorEnum), Mid(CStr(tmpValues), 1, index))
           Else
             crit(i) = New Criteria(CType(DirectCast(LogicalOperators, Byte())(i), LogicalOperator), DirectCast(GroupStarts, Byte())(i), DirectCast(GroupEnds, Byte())(i), critCol, CType(DirectCast(CompOp, Byte())(i), OperatorEnum), tmpValues)

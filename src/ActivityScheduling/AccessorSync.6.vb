@@ -349,9 +349,9 @@ Partial Friend Module AccessorSync
 
 				End If
 
-				' Unlike FindContacts, only "Invalid" values are skipped here. A criterion can
-				' still be built when no column was found.
-				If Not Convert.ToString(value) = "Invalid" Then
+				' As in FindContacts, a criterion is built only when a column was found and the
+				' value is not "Invalid". Otherwise its slot stays Nothing.
+				If Not column Is Nothing AndAlso Not Convert.ToString(value) = "Invalid" Then
 					criteriaItems(index) = New Act.Framework.Lookups.Criteria(CType(logicalOperators(index), Act.Framework.Lookups.LogicalOperator), _
 					CBool(openParens(index)), CBool(closeParens(index)), _
 					column, _
