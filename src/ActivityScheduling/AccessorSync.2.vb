@@ -82,11 +82,11 @@ Partial Module AccessorSync
                 ' stays in the temp folder. The joined path can hold a doubled separator because
                 ' GetTempPath already ends in one, so "\\" is collapsed back to "\".
                 Dim newFileName As String = (Path.GetTempPath() & "\" & Attachment.Trim().Replace("\", "").Replace("/", "").Replace(":", "").Replace("*", "").Replace("?", "").Replace("""", "").Replace("<", "").Replace(">", "").Replace("|", "")).Replace("\\", "\")
-                ' The last four characters are taken as the extension, so "report.pdf" gives
-                ' "report" and ".pdf", and a clash becomes "report_1.pdf", "report_2.pdf" and so
+                ' The text from the last dot is taken as the extension, so "report.docx" gives
+                ' "report" and ".docx", and a clash becomes "report_1.docx", "report_2.docx" and so
                 ' on.
-                Dim baseName As String = Mid(newFileName, 1, Len(newFileName) - 4)
-                Dim extension As String = Mid(newFileName, Len(newFileName) - 3, 4)
+                Dim extension As String = Path.GetExtension(newFileName)
+                Dim baseName As String = Mid(newFileName, 1, Len(newFileName) - Len(extension))
                 Dim c As Integer = 0
                 ' Gives up after 100000 tries, and the last candidate name is then written
                 ' whatever it holds.

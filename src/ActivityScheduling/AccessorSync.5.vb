@@ -129,10 +129,10 @@ Namespace ActivityScheduling
         ' Every criterion is listed, including ones never built.
         For index As Integer = 0 To crit.Length - 1
           Dim ValToSearch As String
-          If CStr(DirectCast(values, Object())(index)) = "" Then
+          If Convert.ToString(DirectCast(values, Object())(index)) = "" Then
             ValToSearch = "(empty)"
           Else
-            ValToSearch = CStr(DirectCast(values, Object())(index))
+            ValToSearch = Convert.ToString(DirectCast(values, Object())(index))
           End If
           sMsg = sMsg & "Item " & CStr(index) & " of the critseria. Got it = " & CType(DirectCast(LogicalOperators, Byte())(index), LogicalOperator).ToString() & ", " & CStr(DirectCast(GroupStarts, Byte())(index)) & ", " & CStr(DirectCast(GroupEnds, Byte())(index)) & ", " & CStr(DirectCast(fields, Object())(index)) & ", " & CType(DirectCast(CompOp, Byte())(index), OperatorEnum).ToString() & ", " & ValToSearch & ")" & vbCrLf
         Next
