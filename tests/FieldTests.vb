@@ -56,6 +56,14 @@ Public Class FieldTests
         Xunit.Assert.Equal("", AccessorSync.ReadDefaultValue("Status", k))
         Xunit.Assert.Equal(5, fd.Attributes.Count)
         Xunit.Assert.False(fw.Database.IsLocked)
+        ' The field removed by another user as the lock is taken: the save fails, the lock is released.
+        AddHandler fw.Database.BeforeDatabaseLock, Sub() fw.Fields.Delete(fd)
+        For Each change In New Action() {Sub() AccessorSync.GetFieldLength("Status", k, 5), Sub() AccessorSync.SetFieldMask("Status", k, "#"),
+                                        Sub() AccessorSync.SetDecimalPrecision("Status", k, 9, 1), Sub() AccessorSync.SetDefaultValue("Status", k, "C")}
+            fw.Fields.Save(fd)
+            Xunit.Assert.Throws(Of InvalidOperationException)(change)
+            Xunit.Assert.False(fw.Database.IsLocked)
+        Next
     End Sub
 
     <Xunit.Fact>
@@ -117,6 +125,11 @@ Public Class FieldTests
         Xunit.Assert.Equal({Act.Framework.Database.RecordType.Contact, Act.Framework.Database.RecordType.Group, Act.Framework.Database.RecordType.Company}, {phone.RecordType, postal.RecordType, work.RecordType})
         Xunit.Assert.Null(Field("Home", FieldKind.Contact))
         Xunit.Assert.False(AccessorSync.FieldMappings.ContainsKey(Tuple.Create(FieldKind.Group, "Postal")))
+        Xunit.Assert.False(fw.Database.IsLocked)
+        ' A template name the record type already has is refused, and the lock released.
+        Xunit.Assert.Throws(Of InvalidOperationException)(Function() AccessorSync.BuildAddressTemplate("Postal", FieldKind.Group))
+        Xunit.Assert.False(fw.Database.IsLocked)
+        Xunit.Assert.Throws(Of InvalidOperationException)(Function() AccessorSync.PersistRecordField("Work", FieldKind.Company, FieldKind2.AddressTemplate, False, False, False, False, Nothing, 0, "", "", 0, 0))
         Xunit.Assert.False(fw.Database.IsLocked)
         ' Renaming the display name, the field found by name or by display name.
         Xunit.Assert.Equal("Nick name", AccessorSync.LookupFieldValue("Nickname", "Nick name", FieldKind.Contact))

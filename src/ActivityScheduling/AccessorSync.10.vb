@@ -338,6 +338,8 @@ Namespace ActivityScheduling
             Catch ex As Exception
                 ' The stage number shows how far provisioning got before the failure.
                 Throw New Exception("" & stage & "" & ex.Message, ex)
+            Finally
+                conn.Close()
             End Try
         End Sub
 

@@ -89,8 +89,11 @@ Namespace ActivityScheduling
             ' The database is locked only around Update and released straight after, so the lock
             ' covers just the save.
             ActFramework.Database.LockDatabase(CType(6, DatabaseLockReason))
-            ActFramework.Fields.Update(fieldDescriptor)
-            ActFramework.Database.UnlockDatabase()
+            Try
+                ActFramework.Fields.Update(fieldDescriptor)
+            Finally
+                ActFramework.Database.UnlockDatabase()
+            End Try
             ' Reports the value from the attribute built here, not one read back after saving.
             Return attrib.Maximum
         End Function
@@ -109,8 +112,11 @@ Namespace ActivityScheduling
                 End If
             Next
             ActFramework.Database.LockDatabase(CType(6, DatabaseLockReason))
-            ActFramework.Fields.Update(fieldDescriptor)
-            ActFramework.Database.UnlockDatabase()
+            Try
+                ActFramework.Fields.Update(fieldDescriptor)
+            Finally
+                ActFramework.Database.UnlockDatabase()
+            End Try
             ' Echoes the requested mask rather than the stored one.
             Return CStr(s)
         End Function
@@ -181,12 +187,14 @@ Namespace ActivityScheduling
             Catch ex As Exception
 
             End Try
-            ActFramework.Fields.Update(fieldDescriptor)
-
             Try
-                If wasInEdit Then ActFramework.Database.UnlockDatabase()
-            Catch ex As Exception
+                ActFramework.Fields.Update(fieldDescriptor)
+            Finally
+                Try
+                    If wasInEdit Then ActFramework.Database.UnlockDatabase()
+                Catch ex As Exception
 
+                End Try
             End Try
             Return s
         End Function
@@ -206,8 +214,11 @@ Namespace ActivityScheduling
                 End If
             Next
             ActFramework.Database.LockDatabase(CType(6, DatabaseLockReason))
-            ActFramework.Fields.Update(fieldDescriptor)
-            ActFramework.Database.UnlockDatabase()
+            Try
+                ActFramework.Fields.Update(fieldDescriptor)
+            Finally
+                ActFramework.Database.UnlockDatabase()
+            End Try
             Return CStr(s)
         End Function
     End Module

@@ -133,16 +133,18 @@ Partial Friend Module AccessorSync
 
             CurrentFramework.Database.LockDatabase(CType(4, DatabaseLockReason))
 
-            Select Case s
-                Case FieldKind2.PhoneTemplate
-                    Dim phoneMap As New PhoneTemplate(CStr(e), type)  'Phone Map Functionality
-                    CurrentFramework.Templates.Add(phoneMap)
-                Case FieldKind2.AddressTemplate
-                    Dim addressMap As New AddressTemplate(CStr(e), type)  'Address Map Functionality
-                    CurrentFramework.Templates.Add(addressMap)
-            End Select
-
-            CurrentFramework.Database.UnlockDatabase()
+            Try
+                Select Case s
+                    Case FieldKind2.PhoneTemplate
+                        Dim phoneMap As New PhoneTemplate(CStr(e), type)  'Phone Map Functionality
+                        CurrentFramework.Templates.Add(phoneMap)
+                    Case FieldKind2.AddressTemplate
+                        Dim addressMap As New AddressTemplate(CStr(e), type)  'Address Map Functionality
+                        CurrentFramework.Templates.Add(addressMap)
+                End Select
+            Finally
+                CurrentFramework.Database.UnlockDatabase()
+            End Try
 
             Return True
 
@@ -155,8 +157,8 @@ Partial Friend Module AccessorSync
 
         fi = New FieldDescriptor(val, type, fieldType)
 
-        ' This lock is released by the unlock after the SQL step, or by the general catch just
-        ' before it rethrows.
+        ' This lock is released by the unlock after the SQL step, or by the catch of the save or of
+        ' the SQL step before it rethrows.
         CurrentFramework.Database.LockDatabase(CType(4, DatabaseLockReason))
 
         Try
@@ -175,11 +177,11 @@ Partial Friend Module AccessorSync
             End Try
             CurrentFramework.Fields.Save(fi) 'Setting Max Length
         Catch ex As Exception
+            CurrentFramework.Database.UnlockDatabase()
             If ex.Message.Contains(GetText(13258)) Then
                 RefreshFieldList(o)
                 Throw New Exception(GetText(13328))
             End If
-            CurrentFramework.Database.UnlockDatabase()
             Throw New Exception(ex.Message, ex)
         End Try
 
@@ -189,17 +191,22 @@ Partial Friend Module AccessorSync
         If val <> CStr(e) Then
 
             sqlCon = New SqlConnection(GetConnectionString())
-            sqlCon.Open()
-            sqlCon.ChangeDatabase(CurrentFramework.DatabaseName)
+            Try
+                sqlCon.Open()
+                sqlCon.ChangeDatabase(CurrentFramework.DatabaseName)
 
-            Dim sqlComm As SqlCommand = New SqlCommand(GetText(13356) _
-            & Replace(CStr(e), GetText(5556), GetText(13440)) _
-            & GetText(13448) & Replace(val, GetText(5556), GetText(13440)) _
-            & GetText(13498) & [Enum].GetName(GetType(FieldKind), o).ToString() _
-             & GetText(13760), sqlCon)
-            sqlComm.ExecuteNonQuery()
-
-            sqlCon.Close()
+                Dim sqlComm As SqlCommand = New SqlCommand(GetText(13356) _
+                & Replace(CStr(e), GetText(5556), GetText(13440)) _
+                & GetText(13448) & Replace(val, GetText(5556), GetText(13440)) _
+                & GetText(13498) & [Enum].GetName(GetType(FieldKind), o).ToString() _
+                 & GetText(13760), sqlCon)
+                sqlComm.ExecuteNonQuery()
+            Catch ex As Exception
+                CurrentFramework.Database.UnlockDatabase()
+                Throw
+            Finally
+                sqlCon.Close()
+            End Try
 
         End If
 
@@ -341,8 +348,11 @@ Partial Friend Module AccessorSync
         aMap = New AddressTemplate(CStr(e), type)
 
         CurrentFramework.Database.LockDatabase(CType(6, DatabaseLockReason))
-        CurrentFramework.Templates.Add(aMap)
-        CurrentFramework.Database.UnlockDatabase()
+        Try
+            CurrentFramework.Templates.Add(aMap)
+        Finally
+            CurrentFramework.Database.UnlockDatabase()
+        End Try
 
         Return CStr(e)
 

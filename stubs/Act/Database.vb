@@ -44,6 +44,15 @@ Namespace Act.Framework
     ''' <summary>The phone and address templates added to the database, in the order added.</summary>
     Public Class TemplateManager
         Inherits List(Of Object)
+
+        ''' <summary>Adds a template; an address template of a name the record type already has is an error.</summary>
+        Public Shadows Sub Add(ByVal template As Object)
+            Dim address As Act.Framework.Database.AddressTemplate = TryCast(template, Act.Framework.Database.AddressTemplate)
+            If address IsNot Nothing AndAlso OfType(Of Act.Framework.Database.AddressTemplate)().Any(Function(t) t.RecordType = address.RecordType AndAlso t.Name = address.Name) Then
+                Throw New InvalidOperationException("A template named " & address.Name & " already exists.")
+            End If
+            MyBase.Add(template)
+        End Sub
     End Class
 
     Public Class PhoneManager

@@ -110,6 +110,11 @@ Namespace Act.Framework
         Public Sub Update(ByVal field As Act.Framework.Database.FieldDescriptor)
             If Not _fields.Contains(field) Then Throw New InvalidOperationException("The field " & field.Name & " does not exist.")
         End Sub
+
+        ''' <summary>Removes a field, as another user of the database can while the plug-in works on it.</summary>
+        Public Sub Delete(ByVal field As Act.Framework.Database.FieldDescriptor)
+            _fields.Remove(field)
+        End Sub
     End Class
 End Namespace
 
