@@ -7,9 +7,9 @@
 <Xunit.Collection("Framework")>
 Public Class SqlTests
     Private Shared ReadOnly Server As String = "localhost," & System.Environment.GetEnvironmentVariable("TDS_STANDIN_PORT")
-    Private Const Severe As String = "System.Data.SqlClient.SqlException: A severe error occurred on the current command.  The results, if any, should be discarded."
-    Private Const ForciblyClosed As String = "System.Data.SqlClient.SqlException: New connection forcibly closed by the remote host."
-    Private Const Mismatch As String = "System.Data.SqlClient.SqlException: Could not compile expression declaration because of a named parameter mismatch."
+    Private Const Severe As String = "A severe error occurred on the current command.  The results, if any, should be discarded."
+    Private Const ForciblyClosed As String = "A transport-level error has occurred when receiving results from the server. (provider: TCP Provider, error: 0 - An existing connection was forcibly closed by the remote host.)"
+    Private Const Mismatch As String = "Could not compile expression declaration because of a named parameter mismatch."
 
     ''' <summary>
     ''' Registers a framework whose connection string names the database, and opens a connection the
@@ -59,6 +59,9 @@ Public Class SqlTests
         Xunit.Assert.Equal(1, Bounded(Function() App.Reporting.ReportFormatter.ExecuteNonQueryWithRetry("INSERT INTO g VALUES (1)", c)))
         Xunit.Assert.True(watch.ElapsedMilliseconds >= 250)
         Xunit.Assert.Equal(1L, Exec(c, "SELECT count(*) FROM g"))
+        ' A command that always fails is given up after ten tries.
+        Dim ex As System.Exception = Xunit.Assert.Throws(Of System.AggregateException)(Function() Bounded(Function() App.Reporting.ReportFormatter.ExecuteNonQueryWithRetry("SELEC 1", c))).InnerException
+        Xunit.Assert.Equal("Unable to run the following command successfully:SELEC 1", ex.Message)
     End Sub
 
     <Xunit.Fact>
@@ -134,5 +137,11 @@ Public Class SqlTests
         ' A SQL error is shown in a message box (closed here) and gives no values.
         System.Windows.Forms.Application.Exit()
         Xunit.Assert.Empty(App.Reporting.ReportFormatter.GetFirstColumnValues(c, "SELECT name FROM nope"))
+    End Sub
+
+    <Xunit.Fact>
+    Public Sub ParseLines_CountsTheLineBreaks()
+        Dim parse As System.Reflection.MethodInfo = GetType(App.Reporting.ReportFormatter).GetNestedType("TextParser", System.Reflection.BindingFlags.NonPublic).GetMethod("ParseLines")
+        Xunit.Assert.Equal(4, parse.Invoke(Nothing, New Object() {1, "ab" & vbLf & "c" & vbLf, False}))
     End Sub
 End Class

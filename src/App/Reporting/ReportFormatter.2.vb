@@ -126,7 +126,7 @@ Namespace App.Reporting
                         ' different trailing text chosen in the same call.
                         sb.AppendFormat("[91192]", sourceText, e.Message, status, IIf(status = "[89504]", "", "[90296]"), New String("-"c, CInt(width - (60 + Len(sourceText) + Len(e.Message) + Len(status) + IIf(status = "[89504]", 29, 11)))), IIf(status = "[89592]", "[91382]", IIf(status = "[89504]", "[91400]", "").ToString()), IIf(status = "[89504]", "", "[91462]"))
                     Case EntryLevel.Warning, EntryLevel.Error
-                        sb.AppendFormat("[90752]", sourceText, e.Message, e.Code.ToString(), IIf(e.Level = EntryLevel.Warning, "[89970]", "[89994]"), status, New String("-"c, CInt(width - (80 + Len(sourceText) * 2 + Len(status) + Len(e.Code.ToString()) + IIf(e.Level = EntryLevel.Warning, 10, 3)))))
+                        sb.AppendFormat("[90752]", sourceText, e.Message, e.Code.ToString(), IIf(e.Level = EntryLevel.Warning, "[89970]", "[89994]"), status, New String("-"c, CInt(width - (80 + Len(sourceText) * 2 + Len(e.Message) + Len(status) + Len(e.Code.ToString()) + IIf(e.Level = EntryLevel.Warning, 10, 3)))))
                     Case EntryLevel.Critical
                         sb.AppendFormat("[90982]", sourceText, e.Message, New String("-"c, width - (82 + Len(sourceText) + Len(e.Message))))
                 End Select

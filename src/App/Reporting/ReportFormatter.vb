@@ -3,15 +3,13 @@ Namespace App.Reporting
 
         ''' <summary>
         ''' Runs a non-query on the caller's connection, retrying on any error, and returns the
-        ''' affected row count.
+        ''' affected row count. After the tenth failure it logs the error and throws.
         ''' </summary>
         Function ExecuteNonQueryWithRetry(ByVal commandString As Object, ByRef connection As System.Data.SqlClient.SqlConnection) As Integer
             Dim success As Boolean = False
             Dim rows As Integer = 0
             Dim exceptionCount As Integer = 0
             Dim ex As Exception = Nothing
-            ' There is no attempt cap here. The loop ends only on success, so a command that
-            ' always fails keeps the caller waiting.
             Do Until success
                 Try
                     rows = New System.Data.SqlClient.SqlCommand(CStr(commandString), connection).ExecuteNonQuery()
@@ -27,14 +25,15 @@ Namespace App.Reporting
                     Exit Do
                 ElseIf exceptionCount = 10 Then
                     EventLog.WriteEntry(My.Application.Info.AssemblyName, "The following command failed repeatedly: " & CStr(commandString) & vbCrLf & ex.Message & vbCrLf & ex.StackTrace, EventLogEntryType.Error)
+                    Throw New System.Exception("Unable to run the following command successfully:" & CStr(commandString), ex)
                 End If
             Loop
             Return rows
         End Function
 
         ''' <summary>
-        ''' Opens its own connection, runs the command, and after success closes and disposes that
-        ''' connection.
+        ''' Opens its own connection, runs the command, and after success or a thrown error closes and
+        ''' disposes that connection.
         ''' </summary>
         Function ExecuteCommandWithReconnect(ByVal commandString As Object, ByVal connectionProvider As Object, ByVal server As Object, ByVal database As Object, ByVal applicationName As Object) As Integer
             Dim connection As System.Data.SqlClient.SqlConnection
@@ -54,9 +53,9 @@ Namespace App.Reporting
                     ' Errors are told apart by their message text, so a change in the provider's
                     ' wording moves an error into the rethrow branch. These two are treated as
                     ' transient: wait, then retry on the same connection.
-                    If errException.Message.Contains("System.Data.SqlClient.SqlException: A severe error occurred on the current command.  The results, if any, should be discarded.") Or errException.Message.Contains("System.Data.SqlClient.SqlException: Could not repair this error.") Then
+                    If errException.Message.Contains("A severe error occurred on the current command.  The results, if any, should be discarded.") Or errException.Message.Contains("Could not repair this error.") Then
                         System.Threading.Thread.Sleep(CommonCore.GetRandom(0, 500))
-                    ElseIf errException.Message.Contains("System.Data.SqlClient.SqlException: New connection forcibly closed by the remote host.") Or errException.Message.Contains("System.Data.SqlClient.SqlException: All connections in the connection pool are in use and the maximum pool size has been reached.") Then
+                    ElseIf errException.Message.Contains("An existing connection was forcibly closed by the remote host.") Or errException.Message.Contains("All connections in the connection pool are in use and the maximum pool size has been reached.") Then
                         Try
                             connection.Close()
                         Catch ex As Exception
@@ -67,7 +66,8 @@ Namespace App.Reporting
                         If connection.State <> ConnectionState.Open Then
                             connection.Open()
                         End If
-                    ElseIf Not errException.Message.Contains("System.Data.SqlClient.SqlException: Could not compile expression declaration because of a named parameter mismatch.") Then
+                    ElseIf Not errException.Message.Contains("Could not compile expression declaration because of a named parameter mismatch.") Then
+                        connection.Dispose()
                         Throw errException
                     End If
                 End Try
@@ -140,9 +140,9 @@ Namespace App.Reporting
                         ' last branch. Recognised transient and reconnect errors retry with no
                         ' cap.
                         exceptionCount = exceptionCount + 1
-                        If errException.Message.Contains("System.Data.SqlClient.SqlException: A severe error occurred on the current command.  The results, if any, should be discarded.") Or errException.Message.Contains("System.Data.SqlClient.SqlException: Could not repair this error.") Then
+                        If errException.Message.Contains("A severe error occurred on the current command.  The results, if any, should be discarded.") Or errException.Message.Contains("Could not repair this error.") Then
                             System.Threading.Thread.Sleep(CommonCore.GetRandom(0, 500))
-                        ElseIf errException.Message.Contains("System.Data.SqlClient.SqlException: New connection forcibly closed by the remote host.") Or errException.Message.Contains("System.Data.SqlClient.SqlException: All connections in the connection pool are in use and the maximum pool size has been reached.") Then
+                        ElseIf errException.Message.Contains("An existing connection was forcibly closed by the remote host.") Or errException.Message.Contains("All connections in the connection pool are in use and the maximum pool size has been reached.") Then
                             Dim connectionString As String = connection.ConnectionString
                             Dim databaseName As String = connection.Database
                             Try
@@ -156,17 +156,18 @@ Namespace App.Reporting
                                 connection.ChangeDatabase(databaseName)
                             Catch ex As Exception
                             End Try
-                        ElseIf Not errException.Message.Contains("System.Data.SqlClient.SqlException: Could not compile expression declaration because of a named parameter mismatch.") Then
+                        ElseIf Not errException.Message.Contains("Could not compile expression declaration because of a named parameter mismatch.") Then
                             If exceptionCount >= 30 Then
                                 Throw New System.Exception("Unable to run the following command successfully:" & commandString, errException)
                             Else
                                 Dim handled As Boolean = False
                                 ' An inner "Table already exists." error is not rethrown. An empty
-                                ' table named "Table" is set instead.
+                                ' table named "Table" is returned instead.
                                 If errException.InnerException IsNot Nothing AndAlso errException.InnerException.Message.Contains("Table already exists.") Then
                                     handled = True
                                     table = New System.Data.DataTable()
                                     table.TableName = "Table"
+                                    success = True
                                 End If
                                 If Not handled Then
                                     If errException IsNot Nothing Then
@@ -195,7 +196,7 @@ Namespace App.Reporting
 
         ''' <summary>
         ''' Works like ExecuteCommandWithReconnect but returns the query's rows. It closes its own
-        ''' connection once the result is copied.
+        ''' connection once the result is copied, or disposes it when it throws.
         ''' </summary>
         Function QueryDataTableWithRetry(ByVal commandString As Object, ByVal connectionProvider As Object, ByVal server As Object, ByVal database As Object, ByVal applicationName As Object) As System.Data.DataTable
             Dim connection As System.Data.SqlClient.SqlConnection
@@ -224,9 +225,9 @@ Namespace App.Reporting
                         End Try
                         success = True
                     Catch errException As Exception
-                        If errException.Message.Contains("System.Data.SqlClient.SqlException: A severe error occurred on the current command.  The results, if any, should be discarded.") Or errException.Message.Contains("System.Data.SqlClient.SqlException: Could not repair this error.") Then
+                        If errException.Message.Contains("A severe error occurred on the current command.  The results, if any, should be discarded.") Or errException.Message.Contains("Could not repair this error.") Then
                             System.Threading.Thread.Sleep(CommonCore.GetRandom(0, 500))
-                        ElseIf errException.Message.Contains("System.Data.SqlClient.SqlException: New connection forcibly closed by the remote host.") Or errException.Message.Contains("System.Data.SqlClient.SqlException: All connections in the connection pool are in use and the maximum pool size has been reached.") Then
+                        ElseIf errException.Message.Contains("An existing connection was forcibly closed by the remote host.") Or errException.Message.Contains("All connections in the connection pool are in use and the maximum pool size has been reached.") Then
                             Try
                                 connection.Close()
                             Catch ex As Exception
@@ -237,7 +238,8 @@ Namespace App.Reporting
                             If connection.State <> ConnectionState.Open Then
                                 connection.Open()
                             End If
-                        ElseIf Not errException.Message.Contains("System.Data.SqlClient.SqlException: Could not compile expression declaration because of a named parameter mismatch.") Then
+                        ElseIf Not errException.Message.Contains("Could not compile expression declaration because of a named parameter mismatch.") Then
+                            connection.Dispose()
                             Throw errException
                         End If
                     End Try

@@ -40,7 +40,7 @@ Partial Module ReportFormatter
         ''' The position is counted from offset, not from the start of the full text.
         ''' </summary>
         Public Shared Function ParseLines(offset As Integer, text As Object, skipPrefixes As Boolean) As Integer
-            Dim position As Integer = 0
+            Dim position As Integer = -1
             Dim depth As Integer = 0
             Dim inBlock As Boolean = False
             Dim inNested As Boolean = False
@@ -51,9 +51,10 @@ Partial Module ReportFormatter
             Dim ch As String
             ' offset must lie between 0 and the text length, or Substring throws.
             text = CStr(text).Substring(offset)
-            ' Splitting on Lf drops the separators, so newline characters are never added to
-            ' position.
+            ' Splitting on Lf drops the separators, so each line adds one to position for the Lf
+            ' before it; position starts at -1, as the first line has none.
             For Each line As String In CStr(text).Split(New Char() {ControlChars.Lf})
+                position += 1
                 For Each part As String In splitter.Split(line)
                     token = part.ToLower()
                     If token IsNot "" AndAlso token IsNot "" Then
