@@ -17,9 +17,7 @@ Public Class ScheduleTests
         Xunit.Assert.False(s.MatchesSchedule())
         ' Without an interval (the three-argument form) it never steps, so it is not due, and returns.
         Dim noInterval As New Scheduling.RecurrenceSchedule(Scheduling.RecurrenceKind.EveryXDays, Now, New ArrayList())
-        Dim run = Threading.Tasks.Task.Run(Function() noInterval.MatchesSchedule())
-        Xunit.Assert.True(run.Wait(5000))
-        Xunit.Assert.False(run.Result)
+        Xunit.Assert.False(SqlTests.Bounded(Function() noInterval.MatchesSchedule()))
         ' Due (4 days ago, or today itself): the time check formats both times with a hidden format,
         ' so they agree whatever the time; GetWeekOfMonth then builds its dates with a hidden
         ' separator, which CDate refuses.

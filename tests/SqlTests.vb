@@ -41,7 +41,7 @@ Public Class SqlTests
     End Sub
 
     ''' <summary>Runs a helper that must come back within 10 s after its gate opened.</summary>
-    Private Shared Function Bounded(Of T)(ByVal helper As System.Func(Of T)) As T
+    Friend Shared Function Bounded(Of T)(ByVal helper As System.Func(Of T)) As T
         Dim task As System.Threading.Tasks.Task(Of T) = System.Threading.Tasks.Task.Run(helper)
         Xunit.Assert.True(task.Wait(10000), "the retry loop did not end")
         Return task.Result
