@@ -1,5 +1,5 @@
 Namespace ActivityScheduling
-''' <summary>Field definitions, field values and record access (AccessorSync.8-17) on the stand-in.</summary>
+''' <summary>Field definitions, field values and record access (AccessorSync) on the stand-in.</summary>
 <Xunit.Collection("Framework")>
 Public Class FieldTests
     Private ReadOnly fw As New Act.Framework.ActFramework()

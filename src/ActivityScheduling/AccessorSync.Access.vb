@@ -1,7 +1,7 @@
 Namespace ActivityScheduling
     Partial Friend Module AccessorSync
 
-        ' ---------------- AccessorSync.17.vb (accessor sync) ----------------
+        ' ---------------- AccessorSync.ContactAccessors ----------------
         ''' <summary>
         ''' The host managers SyncContactAccessors reads and stores accessors through: contacts,
         ''' companies, groups, opportunities. The host keeps one accessor manager for every kind of

@@ -1,7 +1,7 @@
 Namespace ActivityScheduling
     Partial Friend Module AccessorSync
 
-        ' ---------------- AccessorSync.3.vb (activity template wrappers) ----------------
+        ' ---------------- AccessorSync.ActivityCreation (activity template wrappers) ----------------
 
         ''' <summary>The template TryCreateActivity saved last; CreateActivityRecord returns it.</summary>
         Private _lastSavedTemplate As Act.Framework.Activities.ActivityTemplate
@@ -27,7 +27,7 @@ Namespace ActivityScheduling
         Public Function GetFileName(ByVal path As Object) As Object
             Return IO.Path.GetFileName(CStr(path))
         End Function
-        ''' <summary>The folder for files made on the way (the temp folder, as AccessorSync.2.vb uses).</summary>
+        ''' <summary>The folder for files made on the way (the temp folder, as AccessorSync.ActivityLogging.vb uses).</summary>
         Public Function GetWorkFolder() As Object
             Return IO.Path.GetTempPath()
         End Function

@@ -3,7 +3,7 @@ Namespace ActivityScheduling
 
         Public DeveloperMode As Boolean
         Public CaseModeFailed As Boolean
-        ' ---------------- AccessorSync.8/9/10.vb (field definitions) ----------------
+        ' ---------------- AccessorSync.FieldProperties, FieldDefinitions and PhoneTemplates ----------------
         ''' <summary>The host record type of a record kind: the same number (Activity is 4).</summary>
         Public Function GetRecordType(ByVal kind As FieldKind) As Act.Framework.Database.RecordType
             Return CType(kind, Act.Framework.Database.RecordType)
@@ -68,7 +68,7 @@ Namespace ActivityScheduling
             MappingOf(fieldName, kind).RegexSecond = second
         End Sub
 
-        ' ---------------- AccessorSync.11/12/13/15.vb (field values) ----------------
+        ' ---------------- AccessorSync.ApplyUpdate, ApplyFieldValue, TypeCategories and ResolveFieldValue ----------------
         ''' <summary>
         ''' The field accessor of a field of the record kind named by entityTypeKey (LCase of the
         ''' record's simple type name: "contact", "company", "group", "opportunity", "note", "history"),

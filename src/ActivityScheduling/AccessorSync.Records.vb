@@ -14,7 +14,7 @@ Namespace ActivityScheduling
             End Get
         End Property
 
-        ' ---------------- AccessorSync.4.vb (opportunity / company wrappers) ----------------
+        ' ---------------- AccessorSync.OpportunitiesAndCompanies ----------------
         Public Function GetStages(ByVal process As Object) As Object
             Return DirectCast(process, Act.Framework.Opportunities.OpportunityProcess).GetStages()
         End Function
@@ -70,7 +70,7 @@ Namespace ActivityScheduling
             Return DirectCast(companyManager, Act.Framework.LookupManager).LookupCompaniesReplace(DirectCast(criteria, Act.Framework.Lookups.Criteria()))
         End Function
 
-        ' ---------------- AccessorSync.5/6/7.vb (lookups) ----------------
+        ' ---------------- AccessorSync.RecordFilters, ContactCriteria and RecordQueries ----------------
         ''' <summary>The column name of the entity's field; throws when there is no such field.</summary>
         Public Function GetFieldColumnName(ByVal fieldName As Object, ByVal entityName As Object, ByVal flag1 As Boolean, ByVal flag2 As Boolean, ByVal flag3 As Boolean) As Object
             Return DirectCast(GetFieldDescriptor(fieldName, entityName, flag1, flag2), Act.Framework.MutableEntities.MutableEntityFieldDescriptor).ColumnName
