@@ -1,4 +1,4 @@
-''' <summary>Companies, opportunities and lookups (issue 5), run on records made in the host stand-in.</summary>
+''' <summary>Companies, opportunities and lookups, run on records made in the host stand-in.</summary>
 <Xunit.Collection("Framework")>
 Public Class RecordTests
     Private ReadOnly fw As New Act.Framework.ActFramework()
