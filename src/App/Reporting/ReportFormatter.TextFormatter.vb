@@ -3,7 +3,7 @@ Imports System.Text
 Namespace App.Reporting
     Partial Module ReportFormatter
 
-        Partial Private Class TextReportFormatter2
+        Partial Private Class TextReportFormatter
             Inherits FormatterBase
 
             ''' <summary>
