@@ -45,13 +45,13 @@ Namespace App.Reporting
     End Class
 
     Public MustInherit Class FormatterBase
-        Public MustOverride Function FormatMessage(ByVal e As ErrorContext) As String
+        Public MustOverride Function FormatMessage(ByVal entry As ErrorContext) As String
         ''' <summary>
         ''' The width of a ruled line: room for the fixed text and the entry's own texts, so every
         ''' dash run of the block fits.
         ''' </summary>
-        Protected Function GetLineWidth(ByVal text As String, ByVal e As ErrorContext) As Integer
-            Return 120 + Len(text) + 2 * Len(e.Source.ToString()) + Len(e.Message) + Len(CStr(e.Code))
+        Protected Function GetLineWidth(ByVal text As String, ByVal entry As ErrorContext) As Integer
+            Return 120 + Len(text) + 2 * Len(entry.Source.ToString()) + Len(entry.Message) + Len(CStr(entry.Code))
         End Function
     End Class
 End Namespace
