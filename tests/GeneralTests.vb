@@ -39,21 +39,21 @@ Public Class GeneralTests
     End Sub
 
     <Xunit.Fact>
-    Public Sub IsNumericOrDateValueFindsEmptyValues()
+    Public Sub IsEmptyOrZeroFindsEmptyValues()
         For Each empty In New Object() {Nothing, "", Date.MinValue, 0, 0.0, 0D, 0L}
-            Xunit.Assert.True(CompanyContactUpdater.General.IsNumericOrDateValue(empty), CStr(empty))
+            Xunit.Assert.True(CompanyContactUpdater.General.IsEmptyOrZero(empty), CStr(empty))
         Next
         For Each filled In New Object() {"x", #1/1/2020#, 5, -1.5, 2D, 7L, CShort(0), CSng(0), False}
-            Xunit.Assert.False(CompanyContactUpdater.General.IsNumericOrDateValue(filled), CStr(filled))
+            Xunit.Assert.False(CompanyContactUpdater.General.IsEmptyOrZero(filled), CStr(filled))
         Next
     End Sub
 
     <Xunit.Fact>
-    Public Sub IsReversedMatchComparesTheSortedCharacters()
-        Xunit.Assert.True(CompanyContactUpdater.General.IsReversedMatch("abc", "cab"))
-        Xunit.Assert.True(CompanyContactUpdater.General.IsReversedMatch(123, "312"))
-        Xunit.Assert.False(CompanyContactUpdater.General.IsReversedMatch("aab", "abb"))
-        Xunit.Assert.False(CompanyContactUpdater.General.IsReversedMatch("ab", "abc"))
+    Public Sub HasSameCharactersComparesTheSortedCharacters()
+        Xunit.Assert.True(CompanyContactUpdater.General.HasSameCharacters("abc", "cab"))
+        Xunit.Assert.True(CompanyContactUpdater.General.HasSameCharacters(123, "312"))
+        Xunit.Assert.False(CompanyContactUpdater.General.HasSameCharacters("aab", "abb"))
+        Xunit.Assert.False(CompanyContactUpdater.General.HasSameCharacters("ab", "abc"))
     End Sub
 
     <Xunit.Fact>
