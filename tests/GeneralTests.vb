@@ -266,9 +266,9 @@ Public Class GeneralTests
     <Xunit.Fact>
     Public Sub TerminateFunctionsEndTheirNamedProgram()
         EndsIt("DalteTorMonkey", AddressOf CompanyContactUpdater.General.TerminateNamedProcesses)
-        EndsIt("sfPrintUtility", AddressOf CompanyContactUpdater.General.TerminateNamedProcessesLegacy)
-        EndsIt("SymphonyOrder", AddressOf CompanyContactUpdater.General.TerminateNamedProcessesByWindow)
-        EndsIt("KorLMMonkey", AddressOf CompanyContactUpdater.General.WaitForNamedProcessesExit)
+        EndsIt("sfPrintUtility", AddressOf CompanyContactUpdater.General.TerminatePrintUtility)
+        EndsIt("SymphonyOrder", AddressOf CompanyContactUpdater.General.TerminateSymphonyOrder)
+        EndsIt("KorLMMonkey", AddressOf CompanyContactUpdater.General.TerminateKorLMMonkey)
     End Sub
 
     <Xunit.Fact>
@@ -277,7 +277,7 @@ Public Class GeneralTests
         Dim first = StartNamed("sfPrintUtility")
         Dim second = StartNamed("sfPrintUtility")
         Try
-            CompanyContactUpdater.General.TerminateNamedProcessesLegacy()
+            CompanyContactUpdater.General.TerminatePrintUtility()
             Xunit.Assert.Equal(1, {first, second}.Count(Function(p) p.HasExited))
         Finally
             For Each p In {first, second}

@@ -97,7 +97,7 @@ Partial Public Module General
     ''' the same name are left running.
     ''' </summary>
     <Runtime.CompilerServices.MethodImpl(Runtime.CompilerServices.MethodImplOptions.NoInlining)> _
-    Friend Sub TerminateNamedProcessesLegacy()
+    Friend Sub TerminatePrintUtility()
         Dim processes As Process() = System.Diagnostics.Process.GetProcesses
         Dim newInstance As Process = Nothing
         For i As Integer = 0 To processes.Length - 1
@@ -142,7 +142,7 @@ Partial Public Module General
     ''' Same close-then-kill sequence as the other helpers, matched only by process or module name.
     ''' </summary>
     <Runtime.CompilerServices.MethodImpl(Runtime.CompilerServices.MethodImplOptions.NoInlining)> _
-    Friend Sub TerminateNamedProcessesByWindow()
+    Friend Sub TerminateSymphonyOrder()
         Dim processes As Process() = System.Diagnostics.Process.GetProcesses
         Dim newInstance As Process = Nothing
         For i As Integer = 0 To processes.Length - 1
@@ -184,11 +184,10 @@ Partial Public Module General
     End Sub
 
     ''' <summary>
-    ''' Despite its name, this closes the process and forces it to end if needed, the same as the
-    ''' other helpers.
+    ''' Closes the process and forces it to end if needed, the same as the other helpers.
     ''' </summary>
     <Runtime.CompilerServices.MethodImpl(Runtime.CompilerServices.MethodImplOptions.NoInlining)> _
-    Friend Sub WaitForNamedProcessesExit()
+    Friend Sub TerminateKorLMMonkey()
         Dim processes As Process() = System.Diagnostics.Process.GetProcesses
         Dim newInstance As Process = Nothing
         For i As Integer = 0 To processes.Length - 1
