@@ -214,8 +214,8 @@ Public Class GeneralTests
         Xunit.Assert.True(CompanyContactUpdater.General.SetRegistryValue(Microsoft.Win32.RegistryHive.CurrentUser, path, "Name", "text"))
         Xunit.Assert.True(CompanyContactUpdater.General.SetRegistryValueQuietly(Microsoft.Win32.RegistryHive.CurrentUser, path, "Quiet", "q"))
         Xunit.Assert.True(CompanyContactUpdater.General.SetRegistryIntValue(Microsoft.Win32.RegistryHive.CurrentUser, path, "Count", 5))
-        ' Despite its name, DeleteRegistryKey writes the value as well.
-        Xunit.Assert.True(CompanyContactUpdater.General.DeleteRegistryKey(Microsoft.Win32.RegistryHive.CurrentUser, path, "Gone", 7))
+        ' WriteRegistryIntValue writes its value the same way.
+        Xunit.Assert.True(CompanyContactUpdater.General.WriteRegistryIntValue(Microsoft.Win32.RegistryHive.CurrentUser, path, "Gone", 7))
         Dim key = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(path)
         Xunit.Assert.Equal("text", key.GetValue("Name"))
         Xunit.Assert.Equal("q", key.GetValue("Quiet"))
@@ -231,7 +231,7 @@ Public Class GeneralTests
         Xunit.Assert.True(CompanyContactUpdater.General.SetRegistryValue(noHive, "Software\H8Test", "Name", "text"))
         Xunit.Assert.Equal("text", Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\H8Test").GetValue("Name"))
         Xunit.Assert.False(CompanyContactUpdater.General.SetRegistryIntValue(noHive, "Software\H8Test", "Count", 1))
-        Xunit.Assert.False(CompanyContactUpdater.General.DeleteRegistryKey(noHive, "Software\H8Test", "Count", 1))
+        Xunit.Assert.False(CompanyContactUpdater.General.WriteRegistryIntValue(noHive, "Software\H8Test", "Count", 1))
         Xunit.Assert.Throws(Of NullReferenceException)(Function() CompanyContactUpdater.General.SetRegistryValueQuietly(noHive, "Software\H8Test", "Name", "x"))
         ' A value that cannot be stored: False, quietly or after the error message.
         Xunit.Assert.False(CompanyContactUpdater.General.SetRegistryValue(Microsoft.Win32.RegistryHive.CurrentUser, "Software\H8Test", "Name", Nothing, True))

@@ -268,7 +268,7 @@ Namespace CompanyContactUpdater
 		''' Like SetRegistryIntValue, this creates the path and writes value as a DWORD; it returns
 		''' False on any failure.
 		''' </summary>
-		Friend Function DeleteRegistryKey(ByVal hive As RegistryHive, ByVal path As Object, ByVal valueName As Object, ByVal value As Integer) As Boolean
+		Friend Function WriteRegistryIntValue(ByVal hive As RegistryHive, ByVal path As Object, ByVal valueName As Object, ByVal value As Integer) As Boolean
 
 			Try
 
