@@ -1,18 +1,18 @@
 Namespace CompanyContactUpdater
 Partial Public Module General
-    Friend Function ParseFlexibleDate(ByVal e As Object) As DateTime
+    Friend Function ParseFlexibleDate(ByVal value As Object) As DateTime
         Try
 
             ' Nothing here is the default DateTime (1 January 0001), so callers must test for that
             ' value rather than for a null.
-            If TypeOf e Is DBNull Then Return Nothing
-            If (e Is Nothing) Then Return Nothing
-            If Trim(e.ToString) = "" Then Return Nothing
-            If TypeOf e Is DateTime Or TypeOf e Is Date Then Return CDate(e)
+            If TypeOf value Is DBNull Then Return Nothing
+            If (value Is Nothing) Then Return Nothing
+            If Trim(value.ToString) = "" Then Return Nothing
+            If TypeOf value Is DateTime Or TypeOf value Is Date Then Return CDate(value)
 
             ' An exception anywhere in the string branches skips straight to the CDate fallback.
             Try
-                Dim s As String = CStr(e)
+                Dim s As String = CStr(value)
 
 
                 ' Val reads only the leading number, so "12/05/2020" gives 12. The digit branches
@@ -266,7 +266,7 @@ Partial Public Module General
             ' Last resort: the original value goes through CDate, which applies the current
             ' culture's date rules.
             Try
-                Return CDate(e)
+                Return CDate(value)
             Catch ex As Exception
                 Return Nothing
             End Try

@@ -9,7 +9,7 @@ Partial Public Module General
 
     Dim _requestCache As Dictionary(Of String, Net.WebRequest)
 
-    Friend Function DownloadBytes(ByVal e As Object) As Byte()
+    Friend Function DownloadBytes(ByVal url As Object) As Byte()
 
         Dim myData = New List(Of Byte)
 
@@ -22,10 +22,10 @@ Partial Public Module General
 
             ' The cache key is the text before the first tab. For example, "a.txt", a tab, then
             ' "x" gives "a.txt".
-            If e.Contains(vbTab) Then
-                bFileName = CStr(Mid(e, 1, InStr(CStr(e), vbTab, CompareMethod.Text))).Replace(vbTab, "")
+            If url.Contains(vbTab) Then
+                bFileName = CStr(Mid(url, 1, InStr(CStr(url), vbTab, CompareMethod.Text))).Replace(vbTab, "")
             Else
-                bFileName = e
+                bFileName = url
             End If
 
             Try
@@ -33,14 +33,14 @@ Partial Public Module General
             Catch ex As Exception
             End Try
 
-            Dim request As HttpWebRequest = DirectCast(HttpWebRequest.Create(e), HttpWebRequest)
+            Dim request As HttpWebRequest = DirectCast(HttpWebRequest.Create(url), HttpWebRequest)
 
             ' Every call goes to the server, and nothing is stored in the local cache.
             request.CachePolicy = New System.Net.Cache.RequestCachePolicy(System.Net.Cache.RequestCacheLevel.NoCacheNoStore)
             ' Each request gets a fresh container, so cookies the server sets are not carried into
             ' later calls.
             request.CookieContainer = New CookieContainer()
-            request.Referer = New Uri(e).ToString()
+            request.Referer = New Uri(url).ToString()
             ' This limit covers waiting for the response. Reads from the stream fall under
             ' ReadWriteTimeout instead.
             request.Timeout = 10 * 1000
@@ -105,7 +105,7 @@ Partial Public Module General
 
     End Function
 
-    Friend Function DownloadBytesCancellable(e As Object, ByRef iProgress As Integer, ByRef bComplete As Boolean) As Byte()
+    Friend Function DownloadBytesCancellable(url As Object, ByRef iProgress As Integer, ByRef bComplete As Boolean) As Byte()
         Dim myData = New List(Of Byte)
 
         Dim response As WebResponse = Nothing
@@ -116,10 +116,10 @@ Partial Public Module General
             Dim bFileName = ""
 
             ' The cache key is the text before the first tab, as in DownloadBytes.
-            If e.Contains(vbTab) Then
-                bFileName = CStr(Mid(e, 1, InStr(CStr(e), vbTab, CompareMethod.Text))).Replace(vbTab, "")
+            If url.Contains(vbTab) Then
+                bFileName = CStr(Mid(url, 1, InStr(CStr(url), vbTab, CompareMethod.Text))).Replace(vbTab, "")
             Else
-                bFileName = e
+                bFileName = url
             End If
 
             Try
@@ -127,11 +127,11 @@ Partial Public Module General
             Catch ex As Exception
             End Try
 
-            Dim request As HttpWebRequest = DirectCast(HttpWebRequest.Create(e), HttpWebRequest)
+            Dim request As HttpWebRequest = DirectCast(HttpWebRequest.Create(url), HttpWebRequest)
 
             request.CachePolicy = New System.Net.Cache.RequestCachePolicy(System.Net.Cache.RequestCacheLevel.NoCacheNoStore)
             request.CookieContainer = New CookieContainer()
-            request.Referer = New Uri(e).ToString()
+            request.Referer = New Uri(url).ToString()
             request.Timeout = 10 * 1000
             Call App_Ready()
 
@@ -197,14 +197,14 @@ Partial Public Module General
 
         Return myData.ToArray
     End Function
-    Friend Function GetURL(e As Object) As String
+    Friend Function GetURL(url As Object) As String
 
         Dim response As WebResponse = Nothing
         Dim dataStream As Stream = Nothing
 
         Try
 
-            Dim request As HttpWebRequest = DirectCast(HttpWebRequest.Create(e), HttpWebRequest)
+            Dim request As HttpWebRequest = DirectCast(HttpWebRequest.Create(url), HttpWebRequest)
 
             request.Method = "GET"
             request.UseDefaultCredentials = True

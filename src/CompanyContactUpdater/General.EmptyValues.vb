@@ -3,17 +3,17 @@ Partial Public Module General
 
     Private Const TWO_CHAR_VALUE As String = "00"
 
-    Friend Function IsEmptyValue(ByVal e As Object) As Boolean
+    Friend Function IsEmptyValue(ByVal value As Object) As Boolean
         Dim _returnValue As Boolean = False
 
-        If TypeOf e Is DBNull Then
+        If TypeOf value Is DBNull Then
             _returnValue = True
-        ElseIf TypeOf e Is Boolean Then
-            _returnValue = CBool(e)
-        ElseIf e Is Nothing Then
+        ElseIf TypeOf value Is Boolean Then
+            _returnValue = CBool(value)
+        ElseIf value Is Nothing Then
             _returnValue = False
-        ElseIf TypeOf e Is Integer Then
-            If CInt(e) > 0 Then
+        ElseIf TypeOf value Is Integer Then
+            If CInt(value) > 0 Then
                 _returnValue = True
             Else
                 _returnValue = False
@@ -22,21 +22,21 @@ Partial Public Module General
             ' Value is resolved at run time, so an object without that member throws and the Catch
             ' returns False.
             Try
-                If e.Value.ToString() = "" Then
+                If value.Value.ToString() = "" Then
                     _returnValue = True
-                ElseIf Trim(Mid(e.Value.ToString(), 1, 3)) = Constants.HOME Then
+                ElseIf Trim(Mid(value.Value.ToString(), 1, 3)) = Constants.HOME Then
                     _returnValue = True
-                ElseIf Trim(Mid(e.Value.ToString(), 1, 4)) = Constants.CELL Then
+                ElseIf Trim(Mid(value.Value.ToString(), 1, 4)) = Constants.CELL Then
                     _returnValue = True
-                ElseIf Trim(Mid(e.Value.ToString(), 1, 8)) = Constants.SPHON Then
+                ElseIf Trim(Mid(value.Value.ToString(), 1, 8)) = Constants.SPHON Then
                     _returnValue = True
-                ElseIf Len(e.Value.ToString()) = 1 And Trim(e.Value.ToString()) = Constants.FAX Then
+                ElseIf Len(value.Value.ToString()) = 1 And Trim(value.Value.ToString()) = Constants.FAX Then
                     _returnValue = True
-                ElseIf Len(e.Value.ToString()) = 1 And Trim(e.Value.ToString()) = Constants.OTHER Then
+                ElseIf Len(value.Value.ToString()) = 1 And Trim(value.Value.ToString()) = Constants.OTHER Then
                     _returnValue = True
-                ElseIf Len(e.Value.ToString()) = 1 And Trim(e.Value.ToString()) = Chr(48) Then
+                ElseIf Len(value.Value.ToString()) = 1 And Trim(value.Value.ToString()) = Chr(48) Then
                     _returnValue = True
-                ElseIf Len(e.Value.ToString()) = 2 And Trim(e.Value.ToString()) = TWO_CHAR_VALUE Then
+                ElseIf Len(value.Value.ToString()) = 2 And Trim(value.Value.ToString()) = TWO_CHAR_VALUE Then
                     _returnValue = True
                 Else
                     _returnValue = False
