@@ -63,7 +63,7 @@ Namespace CompanyContactUpdater
             End Try
         End Sub
 
-        Private Sub OnBeforeLogoff(ByVal e As Object, ByVal o As EventArgs)
+        Private Sub OnBeforeLogoff(ByVal sender As Object, ByVal e As EventArgs)
             RevokeCommand(MenuName)
             RemoveHandler DirectCast(ApplicationHost.GetApplicationInstance().ActFramework, ActFramework).Database.BeforeDatabaseLock, AddressOf OnDatabaseLock
         End Sub
@@ -83,23 +83,23 @@ Namespace CompanyContactUpdater
             Return ApplicationHost.GetApplicationInstance().Explorer.CommandBarCollection("act-ui://com.act/application/menu").ControlCollection(name) Is Nothing
         End Function
 
-        Private Function GetCommandBarParent(ByVal e As String) As String
-            Return e.Substring(0, e.LastIndexOf("/"))
+        Private Function GetCommandBarParent(ByVal name As String) As String
+            Return name.Substring(0, name.LastIndexOf("/"))
         End Function
 
         ''' <summary>
         ''' Exceptions are swallowed, so running this on both logoff and unload, or when the item is
         ''' absent, never reaches the caller.
         ''' </summary>
-        Private Sub RevokeCommand(ByVal e As String)
+        Private Sub RevokeCommand(ByVal name As String)
             Try
-                ApplicationHost.GetApplicationInstance().RevokeCommand(e)
+                ApplicationHost.GetApplicationInstance().RevokeCommand(name)
 
-                Dim mc As CommandBarControl = ApplicationHost.GetApplicationInstance().Explorer.CommandBarCollection("act-ui://com.act/application/menu").ControlCollection(e)
-                DirectCast(ApplicationHost.GetApplicationInstance().Explorer.CommandBarCollection("act-ui://com.act/application/menu").ControlCollection(GetCommandBarParent(e)), CommandBarControl).RemoveSubItem(mc)
+                Dim mc As CommandBarControl = ApplicationHost.GetApplicationInstance().Explorer.CommandBarCollection("act-ui://com.act/application/menu").ControlCollection(name)
+                DirectCast(ApplicationHost.GetApplicationInstance().Explorer.CommandBarCollection("act-ui://com.act/application/menu").ControlCollection(GetCommandBarParent(name)), CommandBarControl).RemoveSubItem(mc)
 
-                Dim x As CommandBarButton = DirectCast(ApplicationHost.GetApplicationInstance().Explorer.CommandBarCollection("act-ui://com.act/application/menu").ControlCollection(e), CommandBarButton)
-                ApplicationHost.GetApplicationInstance().Explorer.CommandBarCollection.Remove(x)
+                Dim button As CommandBarButton = DirectCast(ApplicationHost.GetApplicationInstance().Explorer.CommandBarCollection("act-ui://com.act/application/menu").ControlCollection(name), CommandBarButton)
+                ApplicationHost.GetApplicationInstance().Explorer.CommandBarCollection.Remove(button)
             Catch ex As Exception
             End Try
         End Sub
@@ -111,7 +111,7 @@ Namespace CompanyContactUpdater
         ''' <summary>
         ''' Start a manual update
         ''' </summary>
-        Private Sub StartUpdate(ByVal lp As String)
+        Private Sub StartUpdate(ByVal commandName As String)
             Try
                 Dim u As New frmUpdateLinkedContacts()
 
