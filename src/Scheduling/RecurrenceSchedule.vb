@@ -258,8 +258,8 @@ Namespace Scheduling
 
             ' A fifth occurrence (value 4) is returned as 6. Example: with the 1st a Wednesday,
             ' Wednesday the 29th counts to 4 and is returned as 6.
-            If occurrence = 4 Then
-                occurrence = 6
+            If occurrence = RecurrenceUnit.Fifth Then
+                occurrence = RecurrenceUnit.FifthLast
             End If
 
             current = Now
@@ -273,8 +273,8 @@ Namespace Scheduling
                 End If
             Next
 
-            If Not foundLater And occurrence = 3 Then
-                occurrence = 5
+            If Not foundLater And occurrence = RecurrenceUnit.Fourth Then
+                occurrence = RecurrenceUnit.FourthLast
             End If
 
             Return CType(occurrence, RecurrenceUnit)
