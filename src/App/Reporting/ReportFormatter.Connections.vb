@@ -2,8 +2,7 @@ Namespace App.Reporting
     Partial Module ReportFormatter
         ''' <summary>
         ''' The names already in use: the first column of the names query, read through
-        ''' GetFirstColumnValues. Its only caller (ProvisionTemplate, never called) blanks the names it
-        ''' compares, so the query's table is not known and its text stays empty.
+        ''' GetFirstColumnValues. Its only caller is ProvisionTemplate, which nothing calls.
         ''' </summary>
         Function GetExistingNames(ByVal connection As System.Data.SqlClient.SqlConnection, ByVal flag As Boolean) As String()
             Return GetFirstColumnValues(connection, "")
