@@ -39,21 +39,21 @@ Public Class GeneralTests
     End Sub
 
     <Xunit.Fact>
-    Public Sub IsNumericOrDateValueFindsEmptyValues()
+    Public Sub IsEmptyOrZeroFindsEmptyValues()
         For Each empty In New Object() {Nothing, "", Date.MinValue, 0, 0.0, 0D, 0L}
-            Xunit.Assert.True(CompanyContactUpdater.General.IsNumericOrDateValue(empty), CStr(empty))
+            Xunit.Assert.True(CompanyContactUpdater.General.IsEmptyOrZero(empty), CStr(empty))
         Next
         For Each filled In New Object() {"x", #1/1/2020#, 5, -1.5, 2D, 7L, CShort(0), CSng(0), False}
-            Xunit.Assert.False(CompanyContactUpdater.General.IsNumericOrDateValue(filled), CStr(filled))
+            Xunit.Assert.False(CompanyContactUpdater.General.IsEmptyOrZero(filled), CStr(filled))
         Next
     End Sub
 
     <Xunit.Fact>
-    Public Sub IsReversedMatchComparesTheSortedCharacters()
-        Xunit.Assert.True(CompanyContactUpdater.General.IsReversedMatch("abc", "cab"))
-        Xunit.Assert.True(CompanyContactUpdater.General.IsReversedMatch(123, "312"))
-        Xunit.Assert.False(CompanyContactUpdater.General.IsReversedMatch("aab", "abb"))
-        Xunit.Assert.False(CompanyContactUpdater.General.IsReversedMatch("ab", "abc"))
+    Public Sub HasSameCharactersComparesTheSortedCharacters()
+        Xunit.Assert.True(CompanyContactUpdater.General.HasSameCharacters("abc", "cab"))
+        Xunit.Assert.True(CompanyContactUpdater.General.HasSameCharacters(123, "312"))
+        Xunit.Assert.False(CompanyContactUpdater.General.HasSameCharacters("aab", "abb"))
+        Xunit.Assert.False(CompanyContactUpdater.General.HasSameCharacters("ab", "abc"))
     End Sub
 
     <Xunit.Fact>
@@ -214,8 +214,8 @@ Public Class GeneralTests
         Xunit.Assert.True(CompanyContactUpdater.General.SetRegistryValue(Microsoft.Win32.RegistryHive.CurrentUser, path, "Name", "text"))
         Xunit.Assert.True(CompanyContactUpdater.General.SetRegistryValueQuietly(Microsoft.Win32.RegistryHive.CurrentUser, path, "Quiet", "q"))
         Xunit.Assert.True(CompanyContactUpdater.General.SetRegistryIntValue(Microsoft.Win32.RegistryHive.CurrentUser, path, "Count", 5))
-        ' Despite its name, DeleteRegistryKey writes the value as well.
-        Xunit.Assert.True(CompanyContactUpdater.General.DeleteRegistryKey(Microsoft.Win32.RegistryHive.CurrentUser, path, "Gone", 7))
+        ' WriteRegistryIntValue writes its value the same way.
+        Xunit.Assert.True(CompanyContactUpdater.General.WriteRegistryIntValue(Microsoft.Win32.RegistryHive.CurrentUser, path, "Gone", 7))
         Dim key = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(path)
         Xunit.Assert.Equal("text", key.GetValue("Name"))
         Xunit.Assert.Equal("q", key.GetValue("Quiet"))
@@ -231,7 +231,7 @@ Public Class GeneralTests
         Xunit.Assert.True(CompanyContactUpdater.General.SetRegistryValue(noHive, "Software\H8Test", "Name", "text"))
         Xunit.Assert.Equal("text", Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\H8Test").GetValue("Name"))
         Xunit.Assert.False(CompanyContactUpdater.General.SetRegistryIntValue(noHive, "Software\H8Test", "Count", 1))
-        Xunit.Assert.False(CompanyContactUpdater.General.DeleteRegistryKey(noHive, "Software\H8Test", "Count", 1))
+        Xunit.Assert.False(CompanyContactUpdater.General.WriteRegistryIntValue(noHive, "Software\H8Test", "Count", 1))
         Xunit.Assert.Throws(Of NullReferenceException)(Function() CompanyContactUpdater.General.SetRegistryValueQuietly(noHive, "Software\H8Test", "Name", "x"))
         ' A value that cannot be stored: False, quietly or after the error message.
         Xunit.Assert.False(CompanyContactUpdater.General.SetRegistryValue(Microsoft.Win32.RegistryHive.CurrentUser, "Software\H8Test", "Name", Nothing, True))
@@ -266,9 +266,9 @@ Public Class GeneralTests
     <Xunit.Fact>
     Public Sub TerminateFunctionsEndTheirNamedProgram()
         EndsIt("DalteTorMonkey", AddressOf CompanyContactUpdater.General.TerminateNamedProcesses)
-        EndsIt("sfPrintUtility", AddressOf CompanyContactUpdater.General.TerminateNamedProcessesLegacy)
-        EndsIt("SymphonyOrder", AddressOf CompanyContactUpdater.General.TerminateNamedProcessesByWindow)
-        EndsIt("KorLMMonkey", AddressOf CompanyContactUpdater.General.WaitForNamedProcessesExit)
+        EndsIt("sfPrintUtility", AddressOf CompanyContactUpdater.General.TerminatePrintUtility)
+        EndsIt("SymphonyOrder", AddressOf CompanyContactUpdater.General.TerminateSymphonyOrder)
+        EndsIt("KorLMMonkey", AddressOf CompanyContactUpdater.General.TerminateKorLMMonkey)
     End Sub
 
     <Xunit.Fact>
@@ -277,7 +277,7 @@ Public Class GeneralTests
         Dim first = StartNamed("sfPrintUtility")
         Dim second = StartNamed("sfPrintUtility")
         Try
-            CompanyContactUpdater.General.TerminateNamedProcessesLegacy()
+            CompanyContactUpdater.General.TerminatePrintUtility()
             Xunit.Assert.Equal(1, {first, second}.Count(Function(p) p.HasExited))
         Finally
             For Each p In {first, second}
