@@ -38,7 +38,7 @@ Namespace ActivityScheduling
         Public Function GetUser(ByVal userManager As Object, ByVal userName As Object) As Object
             Return FindUser(userManager, userName)
         End Function
-        ''' <summary>Saves the record. The stand-in host keeps no access rights, so the security flag changes nothing there.</summary>
+        ''' <summary>Saves the record. The security flag is not used.</summary>
         Public Sub Save(ByVal entity As Object, ByVal security As Object)
             DirectCast(entity, Act.Framework.MutableEntities.MutableEntity).Update()
         End Sub
