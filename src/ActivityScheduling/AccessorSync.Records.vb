@@ -46,15 +46,15 @@ Namespace ActivityScheduling
         Public Function CheckSecurity() As Object
             Return True
         End Function
-        Public Function GetProperty(ByVal entity As Object, ByVal fieldName As Object, ByVal flag1 As Boolean, ByVal flag2 As Boolean, ByVal asText As Boolean) As Object
-            Return ResolveFieldValue(entity, fieldName, flag1, flag2, asText)
+        Public Function GetProperty(ByVal entity As Object, ByVal fieldName As Object, ByVal silent As Boolean, ByVal skipKeyCheck As Boolean, ByVal asText As Boolean) As Object
+            Return ResolveFieldValue(entity, fieldName, silent, skipKeyCheck, asText)
         End Function
         Public Sub CommitChanges(ByVal entity As Object)
             DirectCast(entity, Act.Framework.MutableEntities.MutableEntity).Update()
         End Sub
         ''' <summary>GetFieldDescriptorByFieldName with the entity first.</summary>
-        Public Function RelationshipFieldDescriptor(ByVal source As Object, ByVal fieldName As Object, ByVal flag1 As Boolean, ByVal flag2 As Boolean) As Object
-            Return GetFieldDescriptorByFieldName(fieldName, source, flag1, flag2)
+        Public Function RelationshipFieldDescriptor(ByVal source As Object, ByVal fieldName As Object, ByVal byDisplayName As Boolean, ByVal ignoreCase As Boolean) As Object
+            Return GetFieldDescriptorByFieldName(fieldName, source, byDisplayName, ignoreCase)
         End Function
         Public Function RelationshipColumn(ByVal companyManager As Object, ByVal descriptor As Object) As Object
             Return DirectCast(companyManager, Act.Framework.LookupManager).GetCriteriaColumn(descriptor)
@@ -72,15 +72,15 @@ Namespace ActivityScheduling
 
         ' ---------------- AccessorSync.RecordFilters, ContactCriteria and RecordQueries ----------------
         ''' <summary>The column name of the entity's field; throws when there is no such field.</summary>
-        Public Function GetFieldColumnName(ByVal fieldName As Object, ByVal entityName As Object, ByVal flag1 As Boolean, ByVal flag2 As Boolean, ByVal flag3 As Boolean) As Object
-            Return DirectCast(GetFieldDescriptor(fieldName, entityName, flag1, flag2), Act.Framework.MutableEntities.MutableEntityFieldDescriptor).ColumnName
+        Public Function GetFieldColumnName(ByVal fieldName As Object, ByVal entityName As Object, ByVal byDisplayName As Boolean, ByVal ignoreCase As Boolean, ByVal flag3 As Boolean) As Object
+            Return DirectCast(GetFieldDescriptor(fieldName, entityName, byDisplayName, ignoreCase), Act.Framework.MutableEntities.MutableEntityFieldDescriptor).ColumnName
         End Function
         ''' <summary>The table name of the entity's field; throws when there is no such field.</summary>
-        Public Function GetFieldTableName(ByVal fieldName As Object, ByVal entityName As Object, ByVal flag1 As Boolean, ByVal flag2 As Boolean, ByVal flag3 As Boolean) As Object
-            Return DirectCast(GetFieldDescriptor(fieldName, entityName, flag1, flag2), Act.Framework.MutableEntities.MutableEntityFieldDescriptor).TableName
+        Public Function GetFieldTableName(ByVal fieldName As Object, ByVal entityName As Object, ByVal byDisplayName As Boolean, ByVal ignoreCase As Boolean, ByVal flag3 As Boolean) As Object
+            Return DirectCast(GetFieldDescriptor(fieldName, entityName, byDisplayName, ignoreCase), Act.Framework.MutableEntities.MutableEntityFieldDescriptor).TableName
         End Function
-        Public Function GetFieldDescriptor(ByVal fieldName As Object, ByVal entityName As Object, ByVal flag1 As Boolean, ByVal flag2 As Boolean) As Object
-            Return GetFieldDescriptorByFieldName(fieldName, entityName, flag1, flag2)
+        Public Function GetFieldDescriptor(ByVal fieldName As Object, ByVal entityName As Object, ByVal byDisplayName As Boolean, ByVal ignoreCase As Boolean) As Object
+            Return GetFieldDescriptorByFieldName(fieldName, entityName, byDisplayName, ignoreCase)
         End Function
         ''' <summary>A user-defined contact column is named as the field.</summary>
         Public Function ToUDCFieldName(ByVal fieldName As Object, ByVal flag As Boolean) As Object
@@ -128,8 +128,8 @@ Namespace ActivityScheduling
         Public Function GetEndTimeText(ByVal activity As Object) As Object
             Return ""
         End Function
-        Public Function EvaluatePropertiesFromString(ByVal entity As Object, ByVal fieldName As Object, ByVal flag1 As Boolean, ByVal flag2 As Boolean, ByVal asText As Boolean) As Object
-            Return ResolveFieldValue(entity, fieldName, flag1, flag2, asText)
+        Public Function EvaluatePropertiesFromString(ByVal entity As Object, ByVal fieldName As Object, ByVal silent As Boolean, ByVal skipKeyCheck As Boolean, ByVal asText As Boolean) As Object
+            Return ResolveFieldValue(entity, fieldName, silent, skipKeyCheck, asText)
         End Function
 
         ''' <summary>The worker of CollectElements(Object, …): the collected elements as an array.</summary>
