@@ -225,18 +225,18 @@ Partial Module AccessorSync
     ''' <summary>
     ''' Returns the first company whose rating equals ratingValue, or Nothing when none match.
     ''' </summary>
-    Public Function FindCompany(source As Object, ratingValue As Object) As Act.Framework.Companies.Company
+    Public Function FindCompany(entityName As Object, ratingValue As Object) As Act.Framework.Companies.Company
 
 
         Dim ratingField As Act.Framework.Companies.CompanyFieldDescriptor
 
-        ratingField = CType(RelationshipFieldDescriptor(source, "rating", False, False), Act.Framework.Companies.CompanyFieldDescriptor)
+        ratingField = CType(RelationshipFieldDescriptor(entityName, "rating", False, False), Act.Framework.Companies.CompanyFieldDescriptor)
 
 
         If ratingField Is Nothing Then
             ' If the first descriptor lookup finds nothing, it retries with the last flag set to
             ' True.
-            ratingField = CType(RelationshipFieldDescriptor(source, "rating", False, True), Act.Framework.Companies.CompanyFieldDescriptor)
+            ratingField = CType(RelationshipFieldDescriptor(entityName, "rating", False, True), Act.Framework.Companies.CompanyFieldDescriptor)
         End If
 
 

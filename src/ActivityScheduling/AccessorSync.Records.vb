@@ -53,8 +53,8 @@ Namespace ActivityScheduling
             DirectCast(entity, Act.Framework.MutableEntities.MutableEntity).Update()
         End Sub
         ''' <summary>GetFieldDescriptorByFieldName with the entity first.</summary>
-        Public Function RelationshipFieldDescriptor(ByVal source As Object, ByVal fieldName As Object, ByVal byDisplayName As Boolean, ByVal ignoreCase As Boolean) As Object
-            Return GetFieldDescriptorByFieldName(fieldName, source, byDisplayName, ignoreCase)
+        Public Function RelationshipFieldDescriptor(ByVal entityName As Object, ByVal fieldName As Object, ByVal byDisplayName As Boolean, ByVal ignoreCase As Boolean) As Object
+            Return GetFieldDescriptorByFieldName(fieldName, entityName, byDisplayName, ignoreCase)
         End Function
         Public Function RelationshipColumn(ByVal companyManager As Object, ByVal descriptor As Object) As Object
             Return DirectCast(companyManager, Act.Framework.LookupManager).GetCriteriaColumn(descriptor)
