@@ -253,9 +253,7 @@ Partial Module AccessorSync
 
             ' When several companies share the rating, only the first one the lookup returns is
             ' used.
-            Dim found = CType(companies(0), Company)
-
-            Return found
+            Return companies(0)
 
         Else
 
