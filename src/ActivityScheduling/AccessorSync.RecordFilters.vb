@@ -161,12 +161,12 @@ Namespace ActivityScheduling
       ' Any failure here is silently swallowed and gives Nothing. Unlike the company search, no
       ' message is shown.
       Try
-        Dim subject As CriteriaColumn = ADM.Lookups.GetCriteriaColumn("TBL_CONTACT", field, False)
+        Dim critCol As CriteriaColumn = ADM.Lookups.GetCriteriaColumn("TBL_CONTACT", field, False)
         Dim rawValue As Object
         Dim dateVal As Date
 
-        If subject Is Nothing Then
-          subject = ADM.Lookups.GetCriteriaColumn(GetFieldDescriptor(field, "Contact", False, False))
+        If critCol Is Nothing Then
+          critCol = ADM.Lookups.GetCriteriaColumn(GetFieldDescriptor(field, "Contact", False, False))
         End If
 
         ' Operators 100 and 101 ignore value and compare against Null.
@@ -189,7 +189,7 @@ Namespace ActivityScheduling
         End If
 
         ' A single criterion uses And with no grouping.
-        Dim crit As Criteria() = {New Criteria(LogicalOperator.And, CType(0, Byte), CType(0, Byte), subject, compOp, rawValue)}
+        Dim crit As Criteria() = {New Criteria(LogicalOperator.And, CType(0, Byte), CType(0, Byte), critCol, compOp, rawValue)}
         Return ADM.Lookups.LookupContactsReplace(crit, True, True).GetContacts(Nothing)
       Catch ex As Exception
       End Try
