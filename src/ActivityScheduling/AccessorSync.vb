@@ -25,7 +25,6 @@ Namespace ActivityScheduling
             Dim strFileName As String
             Dim objAttachment As Attachment
             Dim objHistory As History
-            Dim guidHistoryID As Guid
             Dim strResults As String = "" & attachmentPath & ""
 
             Try
@@ -81,8 +80,7 @@ Namespace ActivityScheduling
 
                 objHistory.Update()
 
-                guidHistoryID = objHistory.ID
-                Return guidHistoryID.ToString()
+                Return objHistory.ID.ToString()
 
             Catch ex As Exception
                 strResults = strResults & ex.Message & "" & ex.StackTrace
