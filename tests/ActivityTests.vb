@@ -15,7 +15,7 @@ Public Class ActivityTests
         fw.CurrentUser = meUser
         ActivityScheduling.AccessorSync.RegisterFramework(fw)
         ' The user list is cached once per process; each test starts as a fresh process would.
-        GetType(ActivityScheduling.AccessorSync).GetField("_cachedDelegates", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, Nothing)
+        GetType(ActivityScheduling.AccessorSync).GetField("_cachedUsers", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, Nothing)
     End Sub
 
     Private Function NewUser(ByVal name As String, ByVal display As String) As Act.Framework.Users.User

@@ -195,24 +195,24 @@ Partial Module AccessorSync
             delegateUserId = Nothing
             ' The user list is loaded on first use and kept for the life of the module. Users
             ' added later are not matched by the owner and delegate loops.
-            If _cachedDelegates Is Nothing Then
-                _cachedDelegates = GetAllUsers(GetUserManager(GetFramework()))
+            If _cachedUsers Is Nothing Then
+                _cachedUsers = GetAllUsers(GetUserManager(GetFramework()))
             End If
             If grantor Is Nothing Then
-                For i As Integer = 0 To CType(_cachedDelegates, Array).Length - 1
+                For i As Integer = 0 To CType(_cachedUsers, Array).Length - 1
                     ' The delegate is the first cached user whose user name or display name equals
                     ' followupSubject, trimmed and case-insensitive.
-                    If LowerText(TrimText(GetUserName(CType(_cachedDelegates, Object())(i)))) = LowerText(TrimText(followupSubject)) Or _
-                       LowerText(TrimText(GetDisplayName(CType(_cachedDelegates, Object())(i)))) = LowerText(TrimText(followupSubject)) Then
-                        delegateGrantor = CType(GetGrantor(GetCalendarDelegateManager(GetFramework()), GetUserId(CType(_cachedDelegates, Object())(i))), Act.Framework.CalendarDelegates.CalendarDelegateGrantor)
-                        delegateUserId = GetUserId(CType(_cachedDelegates, Object())(i))
+                    If LowerText(TrimText(GetUserName(CType(_cachedUsers, Object())(i)))) = LowerText(TrimText(followupSubject)) Or _
+                       LowerText(TrimText(GetDisplayName(CType(_cachedUsers, Object())(i)))) = LowerText(TrimText(followupSubject)) Then
+                        delegateGrantor = CType(GetGrantor(GetCalendarDelegateManager(GetFramework()), GetUserId(CType(_cachedUsers, Object())(i))), Act.Framework.CalendarDelegates.CalendarDelegateGrantor)
+                        delegateUserId = GetUserId(CType(_cachedUsers, Object())(i))
                         Exit For
                     End If
                 Next
-                For i As Integer = 0 To CType(_cachedDelegates, Array).Length - 1
-                    If LowerText(TrimText(GetUserName(CType(_cachedDelegates, Object())(i)))) = LowerText(TrimText(ownerName)) Or _
-                       LowerText(TrimText(GetDisplayName(CType(_cachedDelegates, Object())(i)))) = LowerText(TrimText(ownerName)) Then
-                        ownerGrantor = CType(GetGrantor(GetCalendarDelegateManager(GetFramework()), GetUserId(CType(_cachedDelegates, Object())(i))), Act.Framework.CalendarDelegates.CalendarDelegateGrantor)
+                For i As Integer = 0 To CType(_cachedUsers, Array).Length - 1
+                    If LowerText(TrimText(GetUserName(CType(_cachedUsers, Object())(i)))) = LowerText(TrimText(ownerName)) Or _
+                       LowerText(TrimText(GetDisplayName(CType(_cachedUsers, Object())(i)))) = LowerText(TrimText(ownerName)) Then
+                        ownerGrantor = CType(GetGrantor(GetCalendarDelegateManager(GetFramework()), GetUserId(CType(_cachedUsers, Object())(i))), Act.Framework.CalendarDelegates.CalendarDelegateGrantor)
                         Exit For
                     End If
                 Next

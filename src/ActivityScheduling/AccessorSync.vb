@@ -13,7 +13,7 @@ Namespace ActivityScheduling
         ''' Filled on the first scheduling call and kept for the rest of the process. Both
         ''' scheduling functions share it, so users added later are not found by name.
         ''' </summary>
-        Private _cachedDelegates As Object
+        Private _cachedUsers As Object
 
         ''' <summary>
         ''' Returns the new history's ID as a string. On failure it returns diagnostic text instead,
@@ -106,13 +106,13 @@ Namespace ActivityScheduling
 
                 objGrantor = Nothing
 
-                If _cachedDelegates Is Nothing Then
-                    _cachedDelegates = goCA.Users.GetAllUsers()
+                If _cachedUsers Is Nothing Then
+                    _cachedUsers = goCA.Users.GetAllUsers()
                 End If
 
                 ' Same lookup as in ScheduleActivity: case-insensitive, first match wins. objUser
                 ' is reused after the loop.
-                For Each objUser In CType(_cachedDelegates, User())
+                For Each objUser In CType(_cachedUsers, User())
                     If UCase(objUser.UserName) = UCase(scheduledForUserName) Or UCase(objUser.DisplayName) = UCase(scheduledForUserName) Then
                         objGrantor = goCA.CalendarDelegates.GetCalendarDelegateGrantor(objUser.ContactID)
                         Exit For
@@ -181,14 +181,14 @@ Namespace ActivityScheduling
 
                 objGrantor = Nothing
 
-                If _cachedDelegates Is Nothing Then
-                    _cachedDelegates = goCA.Users.GetAllUsers()
+                If _cachedUsers Is Nothing Then
+                    _cachedUsers = goCA.Users.GetAllUsers()
                 End If
 
                 ' Matches on user name or display name, ignoring case, and the first match wins.
                 ' After Exit For, objUser still holds the matched user, which the template call
                 ' needs.
-                For Each objUser In CType(_cachedDelegates, User())
+                For Each objUser In CType(_cachedUsers, User())
                     If UCase(objUser.UserName) = UCase(scheduledForUserName) Or UCase(objUser.DisplayName) = UCase(scheduledForUserName) Then
                         objGrantor = goCA.CalendarDelegates.GetCalendarDelegateGrantor(objUser.ContactID)
                         Exit For
