@@ -170,7 +170,7 @@ Public Class ActivityTests
         Xunit.Assert.Equal(ContactOf(bob), a.Contacts.Single())
         Xunit.Assert.Equal(("Call about renewal", t0, t0.AddDays(1), "Call"), (a.Details, a.StartDateTime, a.EndDateTime, a.ActivityType.Name))
         Xunit.Assert.Equal((True, True, 3), (a.AutoFollowup, a.NoSkipWeekend, a.NextDays))
-        ' Owner ann (delegateFor) schedules through her grant; the delegate bob (followupSubject) gets it.
+        ' Owner ann (delegateFor) schedules through her grant; the delegate bob (scheduledForUserName) gets it.
         Xunit.Assert.Equal((ann.ID, bob.ID), (a.ScheduledBy.UserID, a.ScheduledFor))
         Xunit.Assert.Equal(("High", "Ask again", True, "renewal.txt"), (a.Priority.Name, a.FollowupNotes, a.UseLastConnectedPC, a.AttachFileName))
         Xunit.Assert.Same(users, a.Users)
@@ -198,7 +198,7 @@ Public Class ActivityTests
         Xunit.Assert.Equal(meUser.ID, ownerOf("nobody", Nothing))
         Xunit.Assert.Equal(bob.ID, ownerOf("ann", bob))
         ' An explicit grantor gives the owner grant, but no delegate: the calendar stays the current user's.
-        ActivityScheduling.AccessorSync.TryCreateActivity(Nothing, Nothing, Nothing, t0, t0, Nothing, "", followupSubject:="ann", delegateFor:="ann", grantor:=bob)
+        ActivityScheduling.AccessorSync.TryCreateActivity(Nothing, Nothing, Nothing, t0, t0, Nothing, "", scheduledForUserName:="ann", delegateFor:="ann", grantor:=bob)
         Xunit.Assert.Equal((bob.ID, meUser.ID), (LastActivity().ScheduledBy.UserID, LastActivity().ScheduledFor))
     End Sub
 

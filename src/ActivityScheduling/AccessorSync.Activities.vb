@@ -226,14 +226,14 @@ Namespace ActivityScheduling
         Public Function CreateActivityRecord(ByVal contactIds As Object, ByVal regardingIds As Object, ByVal userIds As Object,
                                              ByVal startDate As DateTime, ByVal dueDate As DateTime, ByVal subject As Object,
                                              ByVal notes As Object, ByVal foNoSkipWeekend As Boolean, ByVal foNextDays As Boolean, ByVal foCount As Integer,
-                                             ByVal attachFileName As String, ByVal followupSubject As String,
+                                             ByVal attachFileName As String, ByVal scheduledForUserName As String,
                                              ByVal activityDelegate As String, ByVal useLastConnectedPC As Boolean,
                                              ByVal followupNotes As String, ByVal priority As String,
                                              ByVal grantorDelegate As Act.Framework.Users.User, ByVal grantor As Act.Framework.Users.User,
                                              ByVal opportunityList As Act.Framework.Opportunities.OpportunityList,
                                              ByVal attachFromAttachmentIdWithFileName As String) As Act.Framework.Activities.Activity
             If Not TryCreateActivity(contactIds, regardingIds, userIds, startDate, dueDate, subject, notes, foNoSkipWeekend, foNextDays, foCount,
-                                     attachFileName, followupSubject, activityDelegate, useLastConnectedPC, followupNotes, priority,
+                                     attachFileName, scheduledForUserName, activityDelegate, useLastConnectedPC, followupNotes, priority,
                                      grantorDelegate, grantor, opportunityList, attachFromAttachmentIdWithFileName) Then Return Nothing
             Return _lastSavedTemplate
         End Function

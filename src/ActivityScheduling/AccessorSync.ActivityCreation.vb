@@ -30,7 +30,7 @@ Partial Module AccessorSync
                                ByVal startDate As DateTime, ByVal dueDate As DateTime, ByVal subject As Object, _
                                 ByVal notes As Object, Optional ByVal autogenFollowup As Boolean = False, _
                                 Optional ByVal autoNoSkipWeekend As Boolean = False, Optional ByVal autoNextDays As Integer = 0, _
-                                Optional ByVal attachFileName As String = "", Optional ByVal followupSubject As String = "", _
+                                Optional ByVal attachFileName As String = "", Optional ByVal scheduledForUserName As String = "", _
                                 Optional ByVal delegateFor As String = "", Optional ByVal useLastConnectedPC As Boolean = False, _
                                 Optional ByVal followupNotes As String = "", Optional ByVal priority As String = "Low", Optional ByVal grantorDelegate As Act.Framework.Users.User = Nothing, _
                                 Optional ByVal grantor As Act.Framework.Users.User = Nothing, Optional ByVal OpportunityList As Act.Framework.Opportunities.OpportunityList = Nothing, Optional ByVal attachFromAttachmentIdWithFileName As String = "") As Boolean
@@ -201,9 +201,9 @@ Partial Module AccessorSync
             If grantor Is Nothing Then
                 For i As Integer = 0 To CType(_cachedUsers, Array).Length - 1
                     ' The delegate is the first cached user whose user name or display name equals
-                    ' followupSubject, trimmed and case-insensitive.
-                    If LowerText(TrimText(GetUserName(CType(_cachedUsers, Object())(i)))) = LowerText(TrimText(followupSubject)) Or _
-                       LowerText(TrimText(GetDisplayName(CType(_cachedUsers, Object())(i)))) = LowerText(TrimText(followupSubject)) Then
+                    ' scheduledForUserName, trimmed and case-insensitive.
+                    If LowerText(TrimText(GetUserName(CType(_cachedUsers, Object())(i)))) = LowerText(TrimText(scheduledForUserName)) Or _
+                       LowerText(TrimText(GetDisplayName(CType(_cachedUsers, Object())(i)))) = LowerText(TrimText(scheduledForUserName)) Then
                         delegateGrantor = CType(GetGrantor(GetCalendarDelegateManager(GetFramework()), GetUserId(CType(_cachedUsers, Object())(i))), Act.Framework.CalendarDelegates.CalendarDelegateGrantor)
                         delegateUserId = GetUserId(CType(_cachedUsers, Object())(i))
                         Exit For
@@ -290,7 +290,7 @@ Partial Module AccessorSync
                                ByVal startDate As DateTime, ByVal dueDate As DateTime, ByVal subject As Object, _
                                 ByVal notes As Object, ByVal autogenFollowup As Boolean, Optional ByVal foNoSkipWeekend As Boolean = False, _
                                 Optional ByVal foNextDays As Boolean = False, Optional ByVal foCount As Integer = 0, _
-                                Optional ByVal attachFileName As String = "", Optional ByVal followupSubject As String = "", _
+                                Optional ByVal attachFileName As String = "", Optional ByVal scheduledForUserName As String = "", _
                                 Optional ByVal activityDelegate As String = "", Optional ByVal useLastConnectedPC As Boolean = False, _
                                 Optional ByVal followupNotes As String = "", Optional ByVal priority As String = "Low", Optional ByVal grantorDelegate As Act.Framework.Users.User = Nothing, _
                                 Optional ByVal grantor As Act.Framework.Users.User = Nothing, Optional ByVal OpportunityList As Act.Framework.Opportunities.OpportunityList = Nothing, Optional ByVal attachFromAttachmentIdWithFileName As String = "") As Act.Framework.Activities.Activity
@@ -344,7 +344,7 @@ Partial Module AccessorSync
             activity = CreateActivityRecord(contactIds, regardingIds, userIds, _
                                 startDate, dueDate, subject, _
                                 notes, foNoSkipWeekend, foNextDays, foCount, _
-                                attachFileName, followupSubject, _
+                                attachFileName, scheduledForUserName, _
                                 activityDelegate, useLastConnectedPC, _
                                 followupNotes, priority, grantorDelegate, grantor, OpportunityList, attachFromAttachmentIdWithFileName)
         End If
