@@ -17,7 +17,7 @@ Imports Act.Framework.SupplementalFiles
 Namespace ActivityScheduling
 Partial Module AccessorSync
 #Region " Variables "
-    Private _lateBinder As Object
+    Private _shortcutFactory As Object
 #End Region
 
 #Region " User Functions "
@@ -58,9 +58,9 @@ Partial Module AccessorSync
                     If MidText(shortcutPath, 1, 1) = DecodeText(4226) Then
                         shortcutPath = DecodeText(4226) & shortcutPath
                     End If
-                    shortcut = CallByName(_lateBinder, DecodeText(4250), CallType.Get, shortcutPath)
-                    CallByName(shortcut, DecodeText(4282), CallType.Let, CallByName(_lateBinder, DecodeText(4306), CallType.Get, attachFromAttachmentIdWithFileName))
-                    CallByName(shortcut, DecodeText(4358), CallType.Let, CallByName(_lateBinder, DecodeText(4306), CallType.Get, GetDirectoryName(attachFromAttachmentIdWithFileName)))
+                    shortcut = CallByName(_shortcutFactory, DecodeText(4250), CallType.Get, shortcutPath)
+                    CallByName(shortcut, DecodeText(4282), CallType.Let, CallByName(_shortcutFactory, DecodeText(4306), CallType.Get, attachFromAttachmentIdWithFileName))
+                    CallByName(shortcut, DecodeText(4358), CallType.Let, CallByName(_shortcutFactory, DecodeText(4306), CallType.Get, GetDirectoryName(attachFromAttachmentIdWithFileName)))
                     CallByName(shortcut, DecodeText(4394), CallType.Let, 4)
                     ' The shortcut is finished through this late-bound call before
                     ' CreateAttachment reads it from shortcutPath.
