@@ -17,7 +17,7 @@ Imports Act.Framework.SupplementalFiles
 Namespace ActivityScheduling
 Partial Module AccessorSync
 #Region " Variables "
-    Private _lateBinder As Object
+    Private _shortcutFactory As Object
 #End Region
 
 #Region " User Functions "
@@ -30,7 +30,7 @@ Partial Module AccessorSync
                                ByVal startDate As DateTime, ByVal dueDate As DateTime, ByVal subject As Object, _
                                 ByVal notes As Object, Optional ByVal autogenFollowup As Boolean = False, _
                                 Optional ByVal autoNoSkipWeekend As Boolean = False, Optional ByVal autoNextDays As Integer = 0, _
-                                Optional ByVal attachFileName As String = "", Optional ByVal followupSubject As String = "", _
+                                Optional ByVal attachFileName As String = "", Optional ByVal scheduledForUserName As String = "", _
                                 Optional ByVal delegateFor As String = "", Optional ByVal useLastConnectedPC As Boolean = False, _
                                 Optional ByVal followupNotes As String = "", Optional ByVal priority As String = "Low", Optional ByVal grantorDelegate As Act.Framework.Users.User = Nothing, _
                                 Optional ByVal grantor As Act.Framework.Users.User = Nothing, Optional ByVal OpportunityList As Act.Framework.Opportunities.OpportunityList = Nothing, Optional ByVal attachFromAttachmentIdWithFileName As String = "") As Boolean
@@ -58,9 +58,9 @@ Partial Module AccessorSync
                     If MidText(shortcutPath, 1, 1) = DecodeText(4226) Then
                         shortcutPath = DecodeText(4226) & shortcutPath
                     End If
-                    shortcut = CallByName(_lateBinder, DecodeText(4250), CallType.Get, shortcutPath)
-                    CallByName(shortcut, DecodeText(4282), CallType.Let, CallByName(_lateBinder, DecodeText(4306), CallType.Get, attachFromAttachmentIdWithFileName))
-                    CallByName(shortcut, DecodeText(4358), CallType.Let, CallByName(_lateBinder, DecodeText(4306), CallType.Get, GetDirectoryName(attachFromAttachmentIdWithFileName)))
+                    shortcut = CallByName(_shortcutFactory, DecodeText(4250), CallType.Get, shortcutPath)
+                    CallByName(shortcut, DecodeText(4282), CallType.Let, CallByName(_shortcutFactory, DecodeText(4306), CallType.Get, attachFromAttachmentIdWithFileName))
+                    CallByName(shortcut, DecodeText(4358), CallType.Let, CallByName(_shortcutFactory, DecodeText(4306), CallType.Get, GetDirectoryName(attachFromAttachmentIdWithFileName)))
                     CallByName(shortcut, DecodeText(4394), CallType.Let, 4)
                     ' The shortcut is finished through this late-bound call before
                     ' CreateAttachment reads it from shortcutPath.
@@ -195,24 +195,24 @@ Partial Module AccessorSync
             delegateUserId = Nothing
             ' The user list is loaded on first use and kept for the life of the module. Users
             ' added later are not matched by the owner and delegate loops.
-            If _cachedDelegates Is Nothing Then
-                _cachedDelegates = GetAllUsers(GetUserManager(GetFramework()))
+            If _cachedUsers Is Nothing Then
+                _cachedUsers = GetAllUsers(GetUserManager(GetFramework()))
             End If
             If grantor Is Nothing Then
-                For i As Integer = 0 To CType(_cachedDelegates, Array).Length - 1
+                For i As Integer = 0 To CType(_cachedUsers, Array).Length - 1
                     ' The delegate is the first cached user whose user name or display name equals
-                    ' followupSubject, trimmed and case-insensitive.
-                    If LowerText(TrimText(GetUserName(CType(_cachedDelegates, Object())(i)))) = LowerText(TrimText(followupSubject)) Or _
-                       LowerText(TrimText(GetDisplayName(CType(_cachedDelegates, Object())(i)))) = LowerText(TrimText(followupSubject)) Then
-                        delegateGrantor = CType(GetGrantor(GetCalendarDelegateManager(GetFramework()), GetUserId(CType(_cachedDelegates, Object())(i))), Act.Framework.CalendarDelegates.CalendarDelegateGrantor)
-                        delegateUserId = GetUserId(CType(_cachedDelegates, Object())(i))
+                    ' scheduledForUserName, trimmed and case-insensitive.
+                    If LowerText(TrimText(GetUserName(CType(_cachedUsers, Object())(i)))) = LowerText(TrimText(scheduledForUserName)) Or _
+                       LowerText(TrimText(GetDisplayName(CType(_cachedUsers, Object())(i)))) = LowerText(TrimText(scheduledForUserName)) Then
+                        delegateGrantor = CType(GetGrantor(GetCalendarDelegateManager(GetFramework()), GetUserId(CType(_cachedUsers, Object())(i))), Act.Framework.CalendarDelegates.CalendarDelegateGrantor)
+                        delegateUserId = GetUserId(CType(_cachedUsers, Object())(i))
                         Exit For
                     End If
                 Next
-                For i As Integer = 0 To CType(_cachedDelegates, Array).Length - 1
-                    If LowerText(TrimText(GetUserName(CType(_cachedDelegates, Object())(i)))) = LowerText(TrimText(ownerName)) Or _
-                       LowerText(TrimText(GetDisplayName(CType(_cachedDelegates, Object())(i)))) = LowerText(TrimText(ownerName)) Then
-                        ownerGrantor = CType(GetGrantor(GetCalendarDelegateManager(GetFramework()), GetUserId(CType(_cachedDelegates, Object())(i))), Act.Framework.CalendarDelegates.CalendarDelegateGrantor)
+                For i As Integer = 0 To CType(_cachedUsers, Array).Length - 1
+                    If LowerText(TrimText(GetUserName(CType(_cachedUsers, Object())(i)))) = LowerText(TrimText(ownerName)) Or _
+                       LowerText(TrimText(GetDisplayName(CType(_cachedUsers, Object())(i)))) = LowerText(TrimText(ownerName)) Then
+                        ownerGrantor = CType(GetGrantor(GetCalendarDelegateManager(GetFramework()), GetUserId(CType(_cachedUsers, Object())(i))), Act.Framework.CalendarDelegates.CalendarDelegateGrantor)
                         Exit For
                     End If
                 Next
@@ -290,7 +290,7 @@ Partial Module AccessorSync
                                ByVal startDate As DateTime, ByVal dueDate As DateTime, ByVal subject As Object, _
                                 ByVal notes As Object, ByVal autogenFollowup As Boolean, Optional ByVal foNoSkipWeekend As Boolean = False, _
                                 Optional ByVal foNextDays As Boolean = False, Optional ByVal foCount As Integer = 0, _
-                                Optional ByVal attachFileName As String = "", Optional ByVal followupSubject As String = "", _
+                                Optional ByVal attachFileName As String = "", Optional ByVal scheduledForUserName As String = "", _
                                 Optional ByVal activityDelegate As String = "", Optional ByVal useLastConnectedPC As Boolean = False, _
                                 Optional ByVal followupNotes As String = "", Optional ByVal priority As String = "Low", Optional ByVal grantorDelegate As Act.Framework.Users.User = Nothing, _
                                 Optional ByVal grantor As Act.Framework.Users.User = Nothing, Optional ByVal OpportunityList As Act.Framework.Opportunities.OpportunityList = Nothing, Optional ByVal attachFromAttachmentIdWithFileName As String = "") As Act.Framework.Activities.Activity
@@ -344,7 +344,7 @@ Partial Module AccessorSync
             activity = CreateActivityRecord(contactIds, regardingIds, userIds, _
                                 startDate, dueDate, subject, _
                                 notes, foNoSkipWeekend, foNextDays, foCount, _
-                                attachFileName, followupSubject, _
+                                attachFileName, scheduledForUserName, _
                                 activityDelegate, useLastConnectedPC, _
                                 followupNotes, priority, grantorDelegate, grantor, OpportunityList, attachFromAttachmentIdWithFileName)
         End If
