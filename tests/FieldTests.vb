@@ -97,7 +97,7 @@ Public Class FieldTests
 
     <Xunit.Fact>
     Public Sub RecordFieldsAndTemplatesAreCreated()
-        Xunit.Assert.True(AccessorSync.PersistRecordField("Nickname", FieldKind.Contact, FieldKind2.Text, True, False, True, True, "m1", 40, "up", "ln", 1, 2))
+        Xunit.Assert.True(AccessorSync.PersistRecordField("Nickname", FieldKind.Contact, FieldDataKind.Text, True, False, True, True, "m1", 40, "up", "ln", 1, 2))
         Dim fd = Field("Nickname", FieldKind.Contact)
         Xunit.Assert.Equal(CType(3, Act.Framework.Database.FieldDataType), fd.FieldDataType)
         Xunit.Assert.Equal(40, AccessorSync.ResolveFieldLength("Nickname", FieldKind.Contact))
@@ -106,17 +106,17 @@ Public Class FieldTests
         Xunit.Assert.Equal(New Object() {"m1", "up", "ln"}, {m.Map, m.MapToUpper, m.LastNameMap})
         Xunit.Assert.Equal({40, 1, 2}, {m.MapLength, m.RegexFirst, m.RegexSecond})
         ' Without the map flag, with no upper-case or last-name map, a zero length is stored as 1.
-        AccessorSync.PersistRecordField("Alias", FieldKind.Company, FieldKind2.Memo, False, False, False, False, "m2", 0, "", Nothing, 0, 0)
+        AccessorSync.PersistRecordField("Alias", FieldKind.Company, FieldDataKind.Memo, False, False, False, False, "m2", 0, "", Nothing, 0, 0)
         m = AccessorSync.FieldMappings(Tuple.Create(FieldKind.Company, "Alias"))
         Xunit.Assert.Null(m.Map) : Xunit.Assert.Null(m.MapToUpper) : Xunit.Assert.Null(m.LastNameMap)
         Xunit.Assert.Equal(1, m.MapLength)
         ' A second field of the same name is refused and the lock released.
-        Dim ex = Xunit.Assert.Throws(Of Exception)(Function() AccessorSync.PersistRecordField("Nickname", FieldKind.Contact, FieldKind2.Text, False, False, False, False, Nothing, 5, "", "", 0, 0))
+        Dim ex = Xunit.Assert.Throws(Of Exception)(Function() AccessorSync.PersistRecordField("Nickname", FieldKind.Contact, FieldDataKind.Text, False, False, False, False, Nothing, 5, "", "", 0, 0))
         Xunit.Assert.Contains("already exists", ex.Message)
         Xunit.Assert.False(fw.Database.IsLocked)
         ' Templates: no field, no mapping.
-        Xunit.Assert.True(AccessorSync.PersistRecordField("Home", FieldKind.Contact, FieldKind2.PhoneTemplate, True, True, True, True, "m", 5, "u", "l", 1, 1))
-        Xunit.Assert.True(AccessorSync.PersistRecordField("Postal", FieldKind.Group, FieldKind2.AddressTemplate, True, True, True, True, "m", 5, "u", "l", 1, 1))
+        Xunit.Assert.True(AccessorSync.PersistRecordField("Home", FieldKind.Contact, FieldDataKind.PhoneTemplate, True, True, True, True, "m", 5, "u", "l", 1, 1))
+        Xunit.Assert.True(AccessorSync.PersistRecordField("Postal", FieldKind.Group, FieldDataKind.AddressTemplate, True, True, True, True, "m", 5, "u", "l", 1, 1))
         Xunit.Assert.Equal("Work", AccessorSync.BuildAddressTemplate("Work", FieldKind.Company))
         Dim phone = DirectCast(fw.Templates(0), Act.Framework.Database.PhoneTemplate)
         Dim postal = DirectCast(fw.Templates(1), Act.Framework.Database.AddressTemplate)
@@ -129,7 +129,7 @@ Public Class FieldTests
         ' A template name the record type already has is refused, and the lock released.
         Xunit.Assert.Throws(Of InvalidOperationException)(Function() AccessorSync.BuildAddressTemplate("Postal", FieldKind.Group))
         Xunit.Assert.False(fw.Database.IsLocked)
-        Xunit.Assert.Throws(Of InvalidOperationException)(Function() AccessorSync.PersistRecordField("Work", FieldKind.Company, FieldKind2.AddressTemplate, False, False, False, False, Nothing, 0, "", "", 0, 0))
+        Xunit.Assert.Throws(Of InvalidOperationException)(Function() AccessorSync.PersistRecordField("Work", FieldKind.Company, FieldDataKind.AddressTemplate, False, False, False, False, Nothing, 0, "", "", 0, 0))
         Xunit.Assert.False(fw.Database.IsLocked)
         ' Renaming the display name, the field found by name or by display name.
         Xunit.Assert.Equal("Nick name", AccessorSync.LookupFieldValue("Nickname", "Nick name", FieldKind.Contact))
@@ -142,13 +142,13 @@ Public Class FieldTests
     End Sub
 
     <Xunit.Fact>
-    Public Sub EachFieldKind2MapsToItsDataType()
-        Dim table As New Dictionary(Of FieldKind2, Integer) From {
-            {FieldKind2.ShortText, 8}, {FieldKind2.Money, 11}, {FieldKind2.Number, 16}, {FieldKind2.Date, 6},
-            {FieldKind2.Address, 10}, {FieldKind2.TrueFalse, 12}, {FieldKind2.Currency, 13}, {FieldKind2.Phone, 0},
-            {FieldKind2.Time, 9}, {FieldKind2.LongText, 5}, {FieldKind2.Percentage, 4}, {FieldKind2.Memo, 1},
-            {FieldKind2.Text, 3}, {FieldKind2.Decimal, 14}, {FieldKind2.Link, 7}, {FieldKind2.File, 2},
-            {FieldKind2.Password, 0}, {FieldKind2.WholeNumber, 0}}
+    Public Sub EachFieldDataKindMapsToItsDataType()
+        Dim table As New Dictionary(Of FieldDataKind, Integer) From {
+            {FieldDataKind.ShortText, 8}, {FieldDataKind.Money, 11}, {FieldDataKind.Number, 16}, {FieldDataKind.Date, 6},
+            {FieldDataKind.Address, 10}, {FieldDataKind.TrueFalse, 12}, {FieldDataKind.Currency, 13}, {FieldDataKind.Phone, 0},
+            {FieldDataKind.Time, 9}, {FieldDataKind.LongText, 5}, {FieldDataKind.Percentage, 4}, {FieldDataKind.Memo, 1},
+            {FieldDataKind.Text, 3}, {FieldDataKind.Decimal, 14}, {FieldDataKind.Link, 7}, {FieldDataKind.File, 2},
+            {FieldDataKind.Password, 0}, {FieldDataKind.WholeNumber, 0}}
         For Each pair In table
             Dim name = "F" & pair.Key.ToString()
             AccessorSync.PersistRecordField(name, FieldKind.Opportunity, pair.Key, False, False, False, False, Nothing, 10, "", "", 0, 0)
@@ -320,15 +320,15 @@ Public Class FieldTests
     Public Sub TypesAndValuesAreCategorized()
         ' The type names are compared with hidden strings, so every type is Text.
         For Each t In {GetType(String), GetType(Integer), GetType(Double), GetType(Date), GetType(Boolean), GetType(Guid)}
-            Xunit.Assert.Equal(FieldKind2.Text, AccessorSync.GetTypeCategory(t))
+            Xunit.Assert.Equal(FieldDataKind.Text, AccessorSync.GetTypeCategory(t))
         Next
-        Xunit.Assert.Equal(FieldKind2.Text, AccessorSync.GetValueCategory("a"))
-        Xunit.Assert.Equal(FieldKind2.WholeNumber, AccessorSync.GetValueCategory(1))
-        Xunit.Assert.Equal(FieldKind2.Number, AccessorSync.GetValueCategory(1.5))
-        Xunit.Assert.Equal(FieldKind2.DateValue, AccessorSync.GetValueCategory(Now))
-        Xunit.Assert.Equal(FieldKind2.Flag, AccessorSync.GetValueCategory(True))
-        Xunit.Assert.Equal(FieldKind2.Text, AccessorSync.GetValueCategory(1L))
-        Xunit.Assert.Equal(FieldKind2.Text, AccessorSync.GetValueCategory(Nothing))
+        Xunit.Assert.Equal(FieldDataKind.Text, AccessorSync.GetValueCategory("a"))
+        Xunit.Assert.Equal(FieldDataKind.WholeNumber, AccessorSync.GetValueCategory(1))
+        Xunit.Assert.Equal(FieldDataKind.Number, AccessorSync.GetValueCategory(1.5))
+        Xunit.Assert.Equal(FieldDataKind.DateValue, AccessorSync.GetValueCategory(Now))
+        Xunit.Assert.Equal(FieldDataKind.Flag, AccessorSync.GetValueCategory(True))
+        Xunit.Assert.Equal(FieldDataKind.Text, AccessorSync.GetValueCategory(1L))
+        Xunit.Assert.Equal(FieldDataKind.Text, AccessorSync.GetValueCategory(Nothing))
     End Sub
 
     ' ---------------- 6. record access ----------------

@@ -36,7 +36,7 @@ Partial Friend Module AccessorSync
 
     End Function
 
-    Public Function PersistRecordField(ByVal e As Object, ByVal o As FieldKind, ByVal s As FieldKind2, ByVal ByValff As Boolean, ByVal ByValln As Boolean, ByVal ByValln2 As Boolean, ByVal ByValmap As Boolean, ByVal m As Object, ByVal mlen As Integer, ByVal smap As Object, ByVal lnmap As Object, ByVal ffmap As Integer, ByVal lnm2ap As Integer) As Boolean
+    Public Function PersistRecordField(ByVal e As Object, ByVal o As FieldKind, ByVal s As FieldDataKind, ByVal ByValff As Boolean, ByVal ByValln As Boolean, ByVal ByValln2 As Boolean, ByVal ByValmap As Boolean, ByVal m As Object, ByVal mlen As Integer, ByVal smap As Object, ByVal lnmap As Object, ByVal ffmap As Integer, ByVal lnm2ap As Integer) As Boolean
 
         'Remarks: core module for saving information
         'Purpose: do the updates
@@ -51,7 +51,7 @@ Partial Friend Module AccessorSync
 
         ' Phone templates return here before any lock is taken or any mapping settings are
         ' written.
-        If s = FieldKind2.PhoneTemplate Then
+        If s = FieldDataKind.PhoneTemplate Then
             BuildPhoneTemplate(e, o)
             Return True
         End If
@@ -62,66 +62,66 @@ Partial Friend Module AccessorSync
 
         Select Case s
 
-        Case FieldKind2.ShortText
+        Case FieldDataKind.ShortText
 
             fieldType = CType(8, FieldDataType)
 
-        Case FieldKind2.Money
+        Case FieldDataKind.Money
 
             fieldType = CType(11, FieldDataType)
 
-        Case FieldKind2.Number
+        Case FieldDataKind.Number
 
             fieldType = CType(16, FieldDataType)
 
-        Case FieldKind2.Date
+        Case FieldDataKind.Date
 
             fieldType = CType(6, FieldDataType)
 
-        Case FieldKind2.Address
+        Case FieldDataKind.Address
 
             fieldType = CType(10, FieldDataType)
 
-        Case FieldKind2.TrueFalse
+        Case FieldDataKind.TrueFalse
 
             fieldType = CType(12, FieldDataType)
 
-        Case FieldKind2.Currency
+        Case FieldDataKind.Currency
 
             fieldType = CType(13, FieldDataType)
 
-        Case FieldKind2.Phone
+        Case FieldDataKind.Phone
 
             fieldType = CType(0, FieldDataType)
 
-        Case FieldKind2.PhoneTemplate, FieldKind2.AddressTemplate
+        Case FieldDataKind.PhoneTemplate, FieldDataKind.AddressTemplate
             isField = False
 
-        Case FieldKind2.Time
+        Case FieldDataKind.Time
             fieldType = CType(9, FieldDataType)
 
-        Case FieldKind2.LongText
+        Case FieldDataKind.LongText
             fieldType = CType(5, FieldDataType)
 
-        Case FieldKind2.Percentage
+        Case FieldDataKind.Percentage
             fieldType = CType(4, FieldDataType)
 
-        Case FieldKind2.Memo
+        Case FieldDataKind.Memo
             fieldType = CType(1, FieldDataType)
 
-        Case FieldKind2.Text
+        Case FieldDataKind.Text
             fieldType = CType(3, FieldDataType)
 
-        Case FieldKind2.Decimal
+        Case FieldDataKind.Decimal
             fieldType = CType(14, FieldDataType)
 
-        Case FieldKind2.Link
+        Case FieldDataKind.Link
             fieldType = CType(7, FieldDataType)
 
-        Case FieldKind2.File
+        Case FieldDataKind.File
             fieldType = CType(2, FieldDataType)
 
-        Case FieldKind2.Password
+        Case FieldDataKind.Password
 
             'Passwords (do nothing)
 
@@ -135,10 +135,10 @@ Partial Friend Module AccessorSync
 
             Try
                 Select Case s
-                    Case FieldKind2.PhoneTemplate
+                    Case FieldDataKind.PhoneTemplate
                         Dim phoneMap As New PhoneTemplate(CStr(e), type)  'Phone Map Functionality
                         CurrentFramework.Templates.Add(phoneMap)
-                    Case FieldKind2.AddressTemplate
+                    Case FieldDataKind.AddressTemplate
                         Dim addressMap As New AddressTemplate(CStr(e), type)  'Address Map Functionality
                         CurrentFramework.Templates.Add(addressMap)
                 End Select
@@ -260,7 +260,7 @@ Partial Friend Module AccessorSync
         End Try
 
         Try
-            If s = FieldKind2.ShortText Or 9 Then
+            If s = FieldDataKind.ShortText Or 9 Then
                 If Not CStr(ffmap) = "" And Not CStr(lnm2ap) = "" Then
                     UpdateMapRegex(e, o, ffmap, lnm2ap)
                 End If

@@ -13,7 +13,7 @@ Namespace ActivityScheduling
         DateTime = 103
     End Enum
 
-    Public Enum FieldKind2
+    Public Enum FieldDataKind
         PhoneTemplate
         ShortText
         Money
