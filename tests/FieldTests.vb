@@ -132,12 +132,12 @@ Public Class FieldTests
         Xunit.Assert.Throws(Of InvalidOperationException)(Function() AccessorSync.PersistRecordField("Work", FieldKind.Company, FieldDataKind.AddressTemplate, False, False, False, False, Nothing, 0, "", "", 0, 0))
         Xunit.Assert.False(fw.Database.IsLocked)
         ' Renaming the display name, the field found by name or by display name.
-        Xunit.Assert.Equal("Nick name", AccessorSync.LookupFieldValue("Nickname", "Nick name", FieldKind.Contact))
-        Xunit.Assert.Equal("Alias name", AccessorSync.LookupFieldValue("Nick name", "Alias name", FieldKind.Contact))
+        Xunit.Assert.Equal("Nick name", AccessorSync.SetFieldDisplayName("Nickname", "Nick name", FieldKind.Contact))
+        Xunit.Assert.Equal("Alias name", AccessorSync.SetFieldDisplayName("Nick name", "Alias name", FieldKind.Contact))
         Xunit.Assert.Equal("Alias name", fd.DisplayName)
-        Xunit.Assert.Equal("", AccessorSync.LookupFieldValue("Unknown", "x", FieldKind.Contact))
+        Xunit.Assert.Equal("", AccessorSync.SetFieldDisplayName("Unknown", "x", FieldKind.Contact))
         ' A failure returns its message, and the lock is released.
-        Xunit.Assert.Contains("String", AccessorSync.LookupFieldValue("Nickname", New Object(), FieldKind.Contact))
+        Xunit.Assert.Contains("String", AccessorSync.SetFieldDisplayName("Nickname", New Object(), FieldKind.Contact))
         Xunit.Assert.False(fw.Database.IsLocked)
     End Sub
 

@@ -9,34 +9,34 @@ Partial Friend Module AccessorSync
     ''' Returns the value of the field's default-value attribute, or an empty string when it has
     ''' none.
     ''' </summary>
-    Public Function ReadDefaultValue(ByVal e As Object, ByVal o As FieldKind) As String
+    Public Function ReadDefaultValue(ByVal fieldName As Object, ByVal kind As FieldKind) As String
 
         'Remarks: Gets values for standard data types
 
         Dim t As RecordType
-        Dim i As FieldDescriptor
+        Dim fi As FieldDescriptor
 
-        t = GetRecordType(o)
+        t = GetRecordType(kind)
 
         Dim fields As FieldDescriptorCollection = CurrentFramework.Fields.GetFields(t)
-        i = Nothing
-        i = CType(fields(CStr(e)), FieldDescriptor)
+        fi = Nothing
+        fi = fields(CStr(fieldName))
 
         ReadDefaultValue = ""
 
-        For j As Integer = 0 To i.Attributes.Count - 1
+        For j As Integer = 0 To fi.Attributes.Count - 1
 
             ' The attribute's type name is compared as text. If several attributes match, the last
             ' one wins.
-            If i.Attributes(j).GetType().ToString() = GetText(13142) Then
-                ReadDefaultValue = CStr(CType(i.Attributes(j), DefaultValueAttribute).Value)
+            If fi.Attributes(j).GetType().ToString() = GetText(13142) Then
+                ReadDefaultValue = CStr(CType(fi.Attributes(j), DefaultValueAttribute).Value)
             End If
 
         Next
 
     End Function
 
-    Public Function PersistRecordField(ByVal e As Object, ByVal o As FieldKind, ByVal s As FieldDataKind, ByVal ByValff As Boolean, ByVal ByValln As Boolean, ByVal ByValln2 As Boolean, ByVal ByValmap As Boolean, ByVal m As Object, ByVal mlen As Integer, ByVal smap As Object, ByVal lnmap As Object, ByVal ffmap As Integer, ByVal lnm2ap As Integer) As Boolean
+    Public Function PersistRecordField(ByVal fieldName As Object, ByVal kind As FieldKind, ByVal dataKind As FieldDataKind, ByVal firstName As Boolean, ByVal lastName As Boolean, ByVal lastName2 As Boolean, ByVal saveMap As Boolean, ByVal map As Object, ByVal mlen As Integer, ByVal upperCaseMap As Object, ByVal lastNameMap As Object, ByVal regexFirst As Integer, ByVal regexSecond As Integer) As Boolean
 
         'Remarks: core module for saving information
         'Purpose: do the updates
@@ -47,12 +47,12 @@ Partial Friend Module AccessorSync
         Dim sqlCon As SqlConnection
         Dim type As RecordType
 
-        type = GetRecordType(o)
+        type = GetRecordType(kind)
 
         ' Phone templates return here before any lock is taken or any mapping settings are
         ' written.
-        If s = FieldDataKind.PhoneTemplate Then
-            BuildPhoneTemplate(e, o)
+        If dataKind = FieldDataKind.PhoneTemplate Then
+            BuildPhoneTemplate(fieldName, kind)
             Return True
         End If
 
@@ -60,7 +60,7 @@ Partial Friend Module AccessorSync
         Dim fieldType As FieldDataType = CType(0, FieldDataType)
         Dim isField As Boolean = True
 
-        Select Case s
+        Select Case dataKind
 
         Case FieldDataKind.ShortText
 
@@ -134,12 +134,12 @@ Partial Friend Module AccessorSync
             CurrentFramework.Database.LockDatabase(CType(4, DatabaseLockReason))
 
             Try
-                Select Case s
+                Select Case dataKind
                     Case FieldDataKind.PhoneTemplate
-                        Dim phoneMap As New PhoneTemplate(CStr(e), type)  'Phone Map Functionality
+                        Dim phoneMap As New PhoneTemplate(CStr(fieldName), type)  'Phone Map Functionality
                         CurrentFramework.Templates.Add(phoneMap)
                     Case FieldDataKind.AddressTemplate
-                        Dim addressMap As New AddressTemplate(CStr(e), type)  'Address Map Functionality
+                        Dim addressMap As New AddressTemplate(CStr(fieldName), type)  'Address Map Functionality
                         CurrentFramework.Templates.Add(addressMap)
                 End Select
             Finally
@@ -150,10 +150,10 @@ Partial Friend Module AccessorSync
 
         End If
 
-        val = CStr(e)
+        val = CStr(fieldName)
         ' Each listed text is removed from the given name, so the saved field name can differ from
-        ' e; the check further down relies on that difference.
-        val = Replace(Replace(Replace(Replace(Replace(Replace(Replace(Replace(CStr(e), GetText(5000), ""), GetText(4226), ""), GetText(158), ""), GetText(13234), ""), GetText(13240), ""), GetText(6230), ""), GetText(13246), ""), GetText(13252), "")
+        ' fieldName; the check further down relies on that difference.
+        val = Replace(Replace(Replace(Replace(Replace(Replace(Replace(Replace(CStr(fieldName), GetText(5000), ""), GetText(4226), ""), GetText(158), ""), GetText(13234), ""), GetText(13240), ""), GetText(6230), ""), GetText(13246), ""), GetText(13252), "")
 
         fi = New FieldDescriptor(val, type, fieldType)
 
@@ -179,7 +179,7 @@ Partial Friend Module AccessorSync
         Catch ex As Exception
             CurrentFramework.Database.UnlockDatabase()
             If ex.Message.Contains(GetText(13258)) Then
-                RefreshFieldList(o)
+                RefreshFieldList(kind)
                 Throw New Exception(GetText(13328))
             End If
             Throw New Exception(ex.Message, ex)
@@ -187,8 +187,8 @@ Partial Friend Module AccessorSync
 
         ' This runs only when the stored name differs from the given one. Both names go through
         ' the same Replace before being joined into the command text, together with the enum name
-        ' of o.
-        If val <> CStr(e) Then
+        ' of kind.
+        If val <> CStr(fieldName) Then
 
             sqlCon = New SqlConnection(GetConnectionString())
             Try
@@ -196,9 +196,9 @@ Partial Friend Module AccessorSync
                 sqlCon.ChangeDatabase(CurrentFramework.DatabaseName)
 
                 Dim sqlComm As SqlCommand = New SqlCommand(GetText(13356) _
-                & Replace(CStr(e), GetText(5556), GetText(13440)) _
+                & Replace(CStr(fieldName), GetText(5556), GetText(13440)) _
                 & GetText(13448) & Replace(val, GetText(5556), GetText(13440)) _
-                & GetText(13498) & [Enum].GetName(GetType(FieldKind), o).ToString() _
+                & GetText(13498) & [Enum].GetName(GetType(FieldKind), kind).ToString() _
                  & GetText(13760), sqlCon)
                 sqlComm.ExecuteNonQuery()
             Catch ex As Exception
@@ -215,30 +215,30 @@ Partial Friend Module AccessorSync
         ' Each mapping update sits in its own Try, so one failure does not skip the rest and the
         ' function still returns True.
         Try
-            UpdateFirstName(e, o, ByValff) 'first name
+            UpdateFirstName(fieldName, kind, firstName) 'first name
         Catch ex As Exception
         End Try
 
         Try
-            UpdateLastName(e, o, ByValln) 'last name
+            UpdateLastName(fieldName, kind, lastName) 'last name
         Catch ex As Exception
         End Try
 
         Try
-            UpdateLastName2(e, o, ByValln2) 'last name
+            UpdateLastName2(fieldName, kind, lastName2) 'last name
         Catch ex As Exception
         End Try
 
         Try
-            If ByValmap Then  'map issue
-                UpdateMap(e, o, m)
+            If saveMap Then  'map issue
+                UpdateMap(fieldName, kind, map)
             End If
         Catch ex As Exception
         End Try
 
         'Save last name to be toupper
         Try
-            If smap <> "" Then UpdateMapToUpper(e, o, smap)
+            If upperCaseMap <> "" Then UpdateMapToUpper(fieldName, kind, upperCaseMap)
         Catch ex As Exception
         End Try
 
@@ -248,21 +248,21 @@ Partial Friend Module AccessorSync
                 If mlen = 0 Then
                     mlen = 1
                 End If
-                UpdateMapLen(e, o, mlen)
+                UpdateMapLen(fieldName, kind, mlen)
             End If
         Catch ex As Exception
         End Try
 
         'Save lastMap
         Try
-            If lnmap <> "" Then UpdateLastNameMap(e, o, lnmap)
+            If lastNameMap <> "" Then UpdateLastNameMap(fieldName, kind, lastNameMap)
         Catch ex As Exception
         End Try
 
         Try
-            If s = FieldDataKind.ShortText Or 9 Then
-                If Not CStr(ffmap) = "" And Not CStr(lnm2ap) = "" Then
-                    UpdateMapRegex(e, o, ffmap, lnm2ap)
+            If dataKind = FieldDataKind.ShortText Or 9 Then
+                If Not CStr(regexFirst) = "" And Not CStr(regexSecond) = "" Then
+                    UpdateMapRegex(fieldName, kind, regexFirst, regexSecond)
                 End If
             End If
         Catch ex As Exception
@@ -274,33 +274,33 @@ Partial Friend Module AccessorSync
 
 
     ''' <summary>
-    ''' Sets the display name of field e to o and returns o. On failure it returns the exception
-    ''' message instead.
+    ''' Sets the display name of the field to displayName and returns displayName. On failure it
+    ''' returns the exception message instead.
     ''' </summary>
-    Public Function LookupFieldValue(ByVal e As Object, ByVal o As Object, ByVal s As FieldKind) As String
+    Public Function SetFieldDisplayName(ByVal fieldName As Object, ByVal displayName As Object, ByVal kind As FieldKind) As String
 
-        Dim aj As String = ""
+        Dim result As String = ""
 
         Try
 
             'Check type
-            Dim type As RecordType = GetRecordType(s)
+            Dim type As RecordType = GetRecordType(kind)
             Dim fi As FieldDescriptor = Nothing
 
             ' Try a direct lookup by name first. If that throws or finds nothing, scan the fields
             ' for a match on Name or DisplayName.
             Try
-                fi = CType(CurrentFramework.Fields.GetFields(type)(CStr(e)), FieldDescriptor)
+                fi = CurrentFramework.Fields.GetFields(type)(CStr(fieldName))
             Catch ex As Exception
             End Try
 
             Try
                 If fi Is Nothing Then
-                    Dim x As FieldDescriptorCollection = CurrentFramework.Fields.GetFields(type)
-                    For j As Integer = 0 To x.Count - 1
+                    Dim fields As FieldDescriptorCollection = CurrentFramework.Fields.GetFields(type)
+                    For j As Integer = 0 To fields.Count - 1
 
-                        If x(j).Name.ToString() = CStr(e) Or x(j).DisplayName.ToString() = CStr(e) Then
-                            fi = x(j)
+                        If fields(j).Name.ToString() = CStr(fieldName) Or fields(j).DisplayName.ToString() = CStr(fieldName) Then
+                            fi = fields(j)
                             Exit For
                         End If
                     Next
@@ -314,16 +314,16 @@ Partial Friend Module AccessorSync
                 ' The lock is taken only when a field is found. The unlock below always runs,
                 ' inside its own Try.
                 CurrentFramework.Database.LockDatabase(CType(6, DatabaseLockReason))
-                fi.DisplayName = o
+                fi.DisplayName = displayName
                 CurrentFramework.Fields.Save(fi)
 
-                aj = CStr(o)
+                result = CStr(displayName)
 
             End If
 
         Catch ex As Exception
 
-            aj = ex.Message
+            result = ex.Message
 
         End Try
 
@@ -332,20 +332,20 @@ Partial Friend Module AccessorSync
         Catch ex As Exception
         End Try
 
-        Return aj
+        Return result
 
     End Function
 
     ''' <summary>
-    ''' Adds an address template named e under a lock and returns that name.
+    ''' Adds an address template of the given name under a lock and returns that name.
     ''' </summary>
-    Public Function BuildAddressTemplate(ByVal e As Object, ByVal o As FieldKind) As String
+    Public Function BuildAddressTemplate(ByVal name As Object, ByVal kind As FieldKind) As String
 
         Dim type As RecordType
         Dim aMap As AddressTemplate
 
-        type = GetRecordType(o)
-        aMap = New AddressTemplate(CStr(e), type)
+        type = GetRecordType(kind)
+        aMap = New AddressTemplate(CStr(name), type)
 
         CurrentFramework.Database.LockDatabase(CType(6, DatabaseLockReason))
         Try
@@ -354,7 +354,7 @@ Partial Friend Module AccessorSync
             CurrentFramework.Database.UnlockDatabase()
         End Try
 
-        Return CStr(e)
+        Return CStr(name)
 
     End Function
 
