@@ -42,7 +42,7 @@ Public Class FieldTests
         Dim k = FieldKind.Contact
         Xunit.Assert.Equal("States", AccessorSync.GetPickListLabel("Status", k))
         Xunit.Assert.Equal({"Open", "Closed"}, AccessorSync.GetPickListItems("Status", k))
-        Xunit.Assert.Equal(25, AccessorSync.GetFieldLength("Status", k, 25))
+        Xunit.Assert.Equal(25, AccessorSync.SetFieldLength("Status", k, 25))
         Xunit.Assert.Equal(25, fd.MaximumLength)
         Xunit.Assert.Equal("(###)", AccessorSync.SetFieldMask("Status", k, "(###)"))
         Xunit.Assert.Equal("(###)", AccessorSync.GetFieldMask("Status", k))
@@ -58,7 +58,7 @@ Public Class FieldTests
         Xunit.Assert.False(fw.Database.IsLocked)
         ' The field removed by another user as the lock is taken: the save fails, the lock is released.
         AddHandler fw.Database.BeforeDatabaseLock, Sub() fw.Fields.Delete(fd)
-        For Each change In New Action() {Sub() AccessorSync.GetFieldLength("Status", k, 5), Sub() AccessorSync.SetFieldMask("Status", k, "#"),
+        For Each change In New Action() {Sub() AccessorSync.SetFieldLength("Status", k, 5), Sub() AccessorSync.SetFieldMask("Status", k, "#"),
                                         Sub() AccessorSync.SetDecimalPrecision("Status", k, 9, 1), Sub() AccessorSync.SetDefaultValue("Status", k, "C")}
             fw.Fields.Save(fd)
             Xunit.Assert.Throws(Of InvalidOperationException)(change)
@@ -70,7 +70,7 @@ Public Class FieldTests
     Public Sub AttributesAreReplacedOnlyWhereOneExists()
         Dim fd = AddField("Plain", FieldKind.Company, 8)
         Dim k = FieldKind.Company
-        Xunit.Assert.Equal(40, AccessorSync.GetFieldLength("Plain", k, 40))
+        Xunit.Assert.Equal(40, AccessorSync.SetFieldLength("Plain", k, 40))
         Xunit.Assert.Equal("#", AccessorSync.SetFieldMask("Plain", k, "#"))
         AccessorSync.SetDecimalPrecision("Plain", k, 9, 1)
         AccessorSync.SetDefaultValue("Plain", k, "x")

@@ -9,13 +9,13 @@ Namespace ActivityScheduling
         ''' Returns the name of the pick list attached to the field, or "" when there is none or the
         ''' lookup throws. If several pick-list attributes match, the last one wins.
         ''' </summary>
-        Public Function GetPickListLabel(ByVal e As Object, ByVal o As FieldKind) As String
+        Public Function GetPickListLabel(ByVal fieldName As Object, ByVal kind As FieldKind) As String
             Dim pValue As PickListAttribute
-            Dim rt As RecordType = CType(o, RecordType)
+            Dim rt As RecordType = CType(kind, RecordType)
             Dim fields As Object = ActFramework.Fields.GetFields(rt)
             ' Indexing `fields` is late-bound because it is typed Object, so this module relies on
             ' Option Strict being off.
-            Dim fieldDescriptor As FieldDescriptor = CType(fields(e), FieldDescriptor)
+            Dim fieldDescriptor As FieldDescriptor = CType(fields(fieldName), FieldDescriptor)
             Dim result As String = ""
             Try
                 For i As Integer = 0 To fieldDescriptor.Attributes.Count - 1
@@ -40,12 +40,12 @@ Namespace ActivityScheduling
         ''' Returns Nothing when no pick list is found or any lookup throws. Otherwise it returns
         ''' each item's Value converted with CStr.
         ''' </summary>
-        Public Function GetPickListItems(ByVal e As Object, ByVal o As FieldKind) As String()
-            Dim rt As RecordType = CType(o, RecordType)
+        Public Function GetPickListItems(ByVal fieldName As Object, ByVal kind As FieldKind) As String()
+            Dim rt As RecordType = CType(kind, RecordType)
             Dim pList As PickListItemCollection
             Dim pValue As PickListAttribute
             Dim fields As Object = ActFramework.Fields.GetFields(rt)
-            Dim fieldDescriptor As FieldDescriptor = CType(fields(e), FieldDescriptor)
+            Dim fieldDescriptor As FieldDescriptor = CType(fields(fieldName), FieldDescriptor)
             pList = Nothing
             Try
                 For i As Integer = 0 To fieldDescriptor.Attributes.Count - 1
@@ -73,14 +73,14 @@ Namespace ActivityScheduling
         End Function
 
         ''' <summary>
-        ''' Despite its name, this writes a new maximum length of s into the field. Only an existing
+        ''' Writes a new maximum length into the field and returns it. Only an existing
         ''' LengthAttribute is replaced; if there is none, the field is still saved unchanged.
         ''' </summary>
-        Public Function GetFieldLength(ByVal e As Object, ByVal o As FieldKind, ByVal s As Integer) As Integer
-            Dim rt As RecordType = CType(o, RecordType)
+        Public Function SetFieldLength(ByVal fieldName As Object, ByVal kind As FieldKind, ByVal length As Integer) As Integer
+            Dim rt As RecordType = CType(kind, RecordType)
             Dim fields As Object = ActFramework.Fields.GetFields(rt)
-            Dim fieldDescriptor As FieldDescriptor = CType(fields(e), FieldDescriptor)
-            Dim attrib As New LengthAttribute(s)
+            Dim fieldDescriptor As FieldDescriptor = CType(fields(fieldName), FieldDescriptor)
+            Dim attrib As New LengthAttribute(length)
             For i As Integer = 0 To fieldDescriptor.Attributes.Count - 1
                 If TypeOf fieldDescriptor.Attributes(i) Is LengthAttribute Then
                     fieldDescriptor.Attributes(i) = attrib
@@ -98,16 +98,16 @@ Namespace ActivityScheduling
             Return attrib.Maximum
         End Function
 
-        Public Function SetFieldMask(ByVal e As Object, ByVal o As FieldKind, ByVal s As Object) As String
-            Dim rt As RecordType = CType(o, RecordType)
+        Public Function SetFieldMask(ByVal fieldName As Object, ByVal kind As FieldKind, ByVal mask As Object) As String
+            Dim rt As RecordType = CType(kind, RecordType)
             Dim attrib As MaskAttribute
             Dim fields As Object = ActFramework.Fields.GetFields(rt)
-            Dim fieldDescriptor As FieldDescriptor = CType(fields(e), FieldDescriptor)
+            Dim fieldDescriptor As FieldDescriptor = CType(fields(fieldName), FieldDescriptor)
             ' Only an existing MaskAttribute is swapped out; a field without one gets no mask
             ' added.
             For i As Integer = 0 To fieldDescriptor.Attributes.Count - 1
                 If TypeOf fieldDescriptor.Attributes(i) Is MaskAttribute Then
-                    attrib = New MaskAttribute(CStr(s))
+                    attrib = New MaskAttribute(CStr(mask))
                     fieldDescriptor.Attributes(i) = attrib
                 End If
             Next
@@ -118,13 +118,13 @@ Namespace ActivityScheduling
                 ActFramework.Database.UnlockDatabase()
             End Try
             ' Echoes the requested mask rather than the stored one.
-            Return CStr(s)
+            Return CStr(mask)
         End Function
 
-        Public Function GetFieldMask(ByVal e As Object, ByVal o As FieldKind) As String
-            Dim rt As RecordType = CType(o, RecordType)
+        Public Function GetFieldMask(ByVal fieldName As Object, ByVal kind As FieldKind) As String
+            Dim rt As RecordType = CType(kind, RecordType)
             Dim fields As Object = ActFramework.Fields.GetFields(rt)
-            Dim fieldDescriptor As FieldDescriptor = CType(fields(e), FieldDescriptor)
+            Dim fieldDescriptor As FieldDescriptor = CType(fields(fieldName), FieldDescriptor)
             Dim result As String = ""
             For i As Integer = 0 To fieldDescriptor.Attributes.Count - 1
                 If TypeOf fieldDescriptor.Attributes(i) Is MaskAttribute Then
@@ -136,10 +136,10 @@ Namespace ActivityScheduling
             Return result
         End Function
 
-        Public Function GetDecimalPrecision(ByVal e As Object, ByVal o As FieldKind) As Integer
-            Dim rt As RecordType = CType(o, RecordType)
+        Public Function GetDecimalPrecision(ByVal fieldName As Object, ByVal kind As FieldKind) As Integer
+            Dim rt As RecordType = CType(kind, RecordType)
             Dim fields As Object = ActFramework.Fields.GetFields(rt)
-            Dim fieldDescriptor As FieldDescriptor = CType(fields(e), FieldDescriptor)
+            Dim fieldDescriptor As FieldDescriptor = CType(fields(fieldName), FieldDescriptor)
             Dim result As Integer = 0
             For i As Integer = 0 To fieldDescriptor.Attributes.Count - 1
                 If TypeOf fieldDescriptor.Attributes(i) Is DecimalPrecisionAttribute Then
@@ -151,10 +151,10 @@ Namespace ActivityScheduling
             Return result
         End Function
 
-        Public Function GetDecimalScale(ByVal e As Object, ByVal o As FieldKind) As Integer
-            Dim rt As RecordType = CType(o, RecordType)
+        Public Function GetDecimalScale(ByVal fieldName As Object, ByVal kind As FieldKind) As Integer
+            Dim rt As RecordType = CType(kind, RecordType)
             Dim fields As Object = ActFramework.Fields.GetFields(rt)
-            Dim fieldDescriptor As FieldDescriptor = CType(fields(e), FieldDescriptor)
+            Dim fieldDescriptor As FieldDescriptor = CType(fields(fieldName), FieldDescriptor)
             Dim result As Integer = 0
             For i As Integer = 0 To fieldDescriptor.Attributes.Count - 1
                 If TypeOf fieldDescriptor.Attributes(i) Is DecimalPrecisionAttribute Then
@@ -164,26 +164,26 @@ Namespace ActivityScheduling
             Return result
         End Function
 
-        Public Function SetDecimalPrecision(ByVal e As Object, ByVal o As FieldKind, ByVal s As Integer, ByVal a As Integer) As Integer
-            Dim rt As RecordType = CType(o, RecordType)
+        Public Function SetDecimalPrecision(ByVal fieldName As Object, ByVal kind As FieldKind, ByVal precision As Integer, ByVal scale As Integer) As Integer
+            Dim rt As RecordType = CType(kind, RecordType)
             Dim attrib As DecimalPrecisionAttribute
             Dim fields As Object = ActFramework.Fields.GetFields(rt)
-            Dim fieldDescriptor As FieldDescriptor = CType(fields(e), FieldDescriptor)
+            Dim fieldDescriptor As FieldDescriptor = CType(fields(fieldName), FieldDescriptor)
 
             For i As Integer = 0 To fieldDescriptor.Attributes.Count - 1
                 If TypeOf fieldDescriptor.Attributes(i) Is DecimalPrecisionAttribute Then
-                    ' Arguments go in as (s, a), and the returned value is s.
-                    attrib = New DecimalPrecisionAttribute(s, a)
+                    ' Arguments go in as (precision, scale), and the returned value is precision.
+                    attrib = New DecimalPrecisionAttribute(precision, scale)
                     fieldDescriptor.Attributes(i) = attrib
                 End If
             Next
 
             ' Records whether this call obtained the lock, so it unlocks only a lock it took. The
             ' update still runs if locking throws.
-            Dim wasInEdit As Boolean = False
+            Dim lockTaken As Boolean = False
             Try
                 ActFramework.Database.LockDatabase(CType(6, DatabaseLockReason))
-                wasInEdit = True
+                lockTaken = True
             Catch ex As Exception
 
             End Try
@@ -191,25 +191,25 @@ Namespace ActivityScheduling
                 ActFramework.Fields.Update(fieldDescriptor)
             Finally
                 Try
-                    If wasInEdit Then ActFramework.Database.UnlockDatabase()
+                    If lockTaken Then ActFramework.Database.UnlockDatabase()
                 Catch ex As Exception
 
                 End Try
             End Try
-            Return s
+            Return precision
         End Function
 
-        Public Function SetDefaultValue(ByVal e As Object, ByVal o As FieldKind, ByVal s As Object) As String
-            Dim rt As RecordType = CType(o, RecordType)
+        Public Function SetDefaultValue(ByVal fieldName As Object, ByVal kind As FieldKind, ByVal value As Object) As String
+            Dim rt As RecordType = CType(kind, RecordType)
             Dim fieldDescriptor As FieldDescriptor
             Dim attrib As DefaultValueAttribute
             Dim fields As Object = ActFramework.Fields.GetFields(rt)
-            fieldDescriptor = CType(fields(e), FieldDescriptor)
+            fieldDescriptor = CType(fields(fieldName), FieldDescriptor)
             For i As Integer = 0 To fieldDescriptor.Attributes.Count - 1
                 ' As with the mask, a default is replaced only where a DefaultValueAttribute
                 ' already exists.
                 If TypeOf fieldDescriptor.Attributes(i) Is DefaultValueAttribute Then
-                    attrib = New DefaultValueAttribute(CStr(s))
+                    attrib = New DefaultValueAttribute(CStr(value))
                     fieldDescriptor.Attributes(i) = attrib
                 End If
             Next
@@ -219,7 +219,7 @@ Namespace ActivityScheduling
             Finally
                 ActFramework.Database.UnlockDatabase()
             End Try
-            Return CStr(s)
+            Return CStr(value)
         End Function
     End Module
 End Namespace
