@@ -1,7 +1,6 @@
 Namespace ActivityScheduling
     Partial Friend Module AccessorSync
 
-        ' ---------------- AccessorSync.ContactAccessors ----------------
         ''' <summary>
         ''' The host managers SyncContactAccessors reads and stores accessors through: contacts,
         ''' companies, groups, opportunities. The host keeps one accessor manager for every kind of

@@ -3,21 +3,21 @@ Namespace ActivityScheduling
 
         Public DeveloperMode As Boolean
         Public CaseModeFailed As Boolean
-        ' ---------------- AccessorSync.FieldProperties, FieldDefinitions and PhoneTemplates ----------------
+        ' ---------------- Field definitions ----------------
         ''' <summary>The host record type of a record kind: the same number (Activity is 4).</summary>
         Public Function GetRecordType(ByVal kind As FieldKind) As Act.Framework.Database.RecordType
             Return CType(kind, Act.Framework.Database.RecordType)
         End Function
         ''' <summary>
-        ''' Adds a phone template named e under a lock and returns that name: the twin of
+        ''' Adds a phone template of the given name under a lock and returns that name: the twin of
         ''' BuildAddressTemplate.
         ''' </summary>
-        Public Function BuildPhoneTemplate(ByVal e As Object, ByVal o As FieldKind) As String
-            Dim pMap As New Act.Framework.Database.PhoneTemplate(CStr(e), GetRecordType(o))
+        Public Function BuildPhoneTemplate(ByVal name As Object, ByVal kind As FieldKind) As String
+            Dim pMap As New Act.Framework.Database.PhoneTemplate(CStr(name), GetRecordType(kind))
             CurrentFramework.Database.LockDatabase(CType(6, Act.Framework.Database.DatabaseLockReason))
             CurrentFramework.Templates.Add(pMap)
             CurrentFramework.Database.UnlockDatabase()
-            Return CStr(e)
+            Return CStr(name)
         End Function
         ''' <summary>
         ''' Called after a save found the field already there. The field lists are read from the
@@ -68,7 +68,7 @@ Namespace ActivityScheduling
             MappingOf(fieldName, kind).RegexSecond = second
         End Sub
 
-        ' ---------------- AccessorSync.ApplyUpdate, ApplyFieldValue, TypeCategories and ResolveFieldValue ----------------
+        ' ---------------- Field values ----------------
         ''' <summary>
         ''' The field accessor of a field of the record kind named by entityTypeKey (LCase of the
         ''' record's simple type name: "contact", "company", "group", "opportunity", "note", "history"),
@@ -168,8 +168,8 @@ Namespace ActivityScheduling
             Return LookupConversion(conversion)
         End Function
         ''' <summary>The field accessor of a table's field ("TBL_CONTACT", …): GetFieldDescriptorByFieldName.</summary>
-        Public Function GetFieldAccessor(ByVal tableName As Object, ByVal fieldName As Object, ByVal flag1 As Boolean, ByVal flag2 As Boolean) As Object
-            Return GetFieldDescriptorByFieldName(fieldName, Replace(UCase(CStr(tableName)), "TBL_", ""), flag1, flag2)
+        Public Function GetFieldAccessor(ByVal tableName As Object, ByVal fieldName As Object, ByVal byDisplayName As Boolean, ByVal ignoreCase As Boolean) As Object
+            Return GetFieldDescriptorByFieldName(fieldName, Replace(UCase(CStr(tableName)), "TBL_", ""), byDisplayName, ignoreCase)
         End Function
         Public Function NullToEmpty(ByVal value As Object) As String
             Return If(value Is Nothing OrElse value Is DBNull.Value, "", CStr(value))
