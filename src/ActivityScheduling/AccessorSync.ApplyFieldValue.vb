@@ -4,16 +4,16 @@ Namespace ActivityScheduling
 Partial Module AccessorSync
 
     ''' <summary>
-    ''' Writes one imported value s into field accessor o for record e. A null o does nothing. s is
-    ''' only read, never assigned, so the caller's variable keeps its value. With rethrow True,
-    ''' errors reach the caller instead of being shown.
+    ''' Writes one imported value into the field accessor field for the record entity. A null field
+    ''' does nothing. value is only read, never assigned, so the caller's variable keeps its value.
+    ''' With rethrow True, errors reach the caller instead of being shown.
     ''' </summary>
-    Public Sub ApplyFieldValue(ByVal e As Object, ByVal o As Object, ByRef s As Object, Optional ByVal rethrow As Boolean = False)
+    Public Sub ApplyFieldValue(ByVal entity As Object, ByVal field As Object, ByRef value As Object, Optional ByVal rethrow As Boolean = False)
         ' Holds the last step reached. The outer handler reports it, so a failure while clearing a
         ' field reports "Getting string value".
         Dim stage As String = ""
-        Dim v As Object = s
-        If Not o Is Nothing Then
+        Dim v As Object = value
+        If Not field Is Nothing Then
             Try
                 stage = "Determining how to process data"
                 ' A null import is treated like an empty string, so it clears the field.
@@ -25,73 +25,73 @@ Partial Module AccessorSync
                     ' case handling.
                     If v = "*" Or v = "" Then
                         stage = "Getting field info"
-                        Dim f As Object = o.GetField
+                        Dim f As Object = field.GetField
                         ' Each data type code has its own clear value: "", Nothing, False, or the
                         ' three writes "*", "", Nothing in that order. If one of those writes
                         ' throws, the later ones are skipped. A code not listed here writes
                         ' nothing, but the method still exits.
                         If f = CType(13, FieldDataType) Then
                             stage = "Getting string value"
-                            o.SetValue(e, "*")
-                            o.SetValue(e, "")
-                            o.SetValue(e, Nothing)
+                            field.SetValue(entity, "*")
+                            field.SetValue(entity, "")
+                            field.SetValue(entity, Nothing)
                         ElseIf f = CType(15, FieldDataType) Then
                             stage = "Getting string value"
-                            o.SetValue(e, Nothing)
+                            field.SetValue(entity, Nothing)
                         ElseIf f = CType(1, FieldDataType) Then
                             stage = "Getting string value"
-                            o.SetValue(e, "")
+                            field.SetValue(entity, "")
                         ElseIf f = CType(8, FieldDataType) Then
                             stage = "Getting string value"
-                            o.SetValue(e, Nothing)
+                            field.SetValue(entity, Nothing)
                         ElseIf f = CType(10, FieldDataType) Then
                             stage = "Getting string value"
-                            o.SetValue(e, "*")
-                            o.SetValue(e, "")
-                            o.SetValue(e, Nothing)
+                            field.SetValue(entity, "*")
+                            field.SetValue(entity, "")
+                            field.SetValue(entity, Nothing)
                         ElseIf f = CType(12, FieldDataType) Then
                             stage = "Getting string value"
-                            o.SetValue(e, "*")
-                            o.SetValue(e, "")
-                            o.SetValue(e, Nothing)
+                            field.SetValue(entity, "*")
+                            field.SetValue(entity, "")
+                            field.SetValue(entity, Nothing)
                         ElseIf f = CType(9, FieldDataType) Then
                             stage = "Getting string value"
-                            o.SetValue(e, Nothing)
+                            field.SetValue(entity, Nothing)
                         ElseIf f = CType(16, FieldDataType) Then
                             stage = "Getting string value"
-                            o.SetValue(e, "")
+                            field.SetValue(entity, "")
                         ElseIf f = CType(2, FieldDataType) Then
                             stage = "Getting string value"
-                            o.SetValue(e, "")
+                            field.SetValue(entity, "")
                         ElseIf f = CType(3, FieldDataType) Then
                             stage = "Getting string value"
-                            o.SetValue(e, "")
+                            field.SetValue(entity, "")
                         ElseIf f = CType(5, FieldDataType) Then
                             stage = "Getting string value"
-                            o.SetValue(e, "")
+                            field.SetValue(entity, "")
                         ElseIf f = CType(7, FieldDataType) Then
                             stage = "Getting string value"
-                            o.SetValue(e, Nothing)
+                            field.SetValue(entity, Nothing)
                         ElseIf f = CType(17, FieldDataType) Then
                             stage = "Getting string value"
-                            o.SetValue(e, "")
+                            field.SetValue(entity, "")
                         ElseIf f = CType(14, FieldDataType) Then
                             stage = "Getting string value"
-                            o.SetValue(e, Nothing)
+                            field.SetValue(entity, Nothing)
                         ElseIf f = CType(11, FieldDataType) Then
                             stage = "Getting string value"
-                            o.SetValue(e, "*")
-                            o.SetValue(e, "")
-                            o.SetValue(e, Nothing)
+                            field.SetValue(entity, "*")
+                            field.SetValue(entity, "")
+                            field.SetValue(entity, Nothing)
                         ElseIf f = CType(4, FieldDataType) Then
                             stage = "Getting string value"
-                            o.SetValue(e, "")
+                            field.SetValue(entity, "")
                         ElseIf f = CType(6, FieldDataType) Then
                             stage = "Getting string value"
-                            o.SetValue(e, "")
+                            field.SetValue(entity, "")
                         ElseIf f = CType(0, FieldDataType) Then
                             stage = "Getting string value"
-                            o.SetValue(e, False)
+                            field.SetValue(entity, False)
                         End If
                         stage = "Exiting method"
                         Exit Sub
@@ -100,10 +100,10 @@ Partial Module AccessorSync
                 Try
                     ' If conversion fails, a message is always shown, whatever DeveloperMode or
                     ' rethrow is. The method then carries on with the unconverted value.
-                    v = ConvertImportValue(o, v)
+                    v = ConvertImportValue(field, v)
                 Catch ex As Exception
                     Try
-                        MsgBox("There is an issue with using the imported value for the field " & o.GetField.ToString & ", because of: " & ex.Message, MsgBoxStyle.OkOnly)
+                        MsgBox("There is an issue with using the imported value for the field " & field.GetField.ToString & ", because of: " & ex.Message, MsgBoxStyle.OkOnly)
                     Catch ex2 As Exception
                         ' Fallback for when building the first message fails, for example if
                         ' GetField throws.
@@ -113,39 +113,39 @@ Partial Module AccessorSync
                 Try
                     ' Both properties are compared as strings. Only "Normal" together with "True"
                     ' uses the case-mode write. Every other field is set directly.
-                    If Not (String.Equals(CStr(o.AutoCaseMode), "Normal") And String.Equals(CStr(o.EncryptionEnabled), "True")) Then
-                        o.SetValue(e, v)
+                    If Not (String.Equals(CStr(field.AutoCaseMode), "Normal") And String.Equals(CStr(field.EncryptionEnabled), "True")) Then
+                        field.SetValue(entity, v)
                     Else
                         Try
                             ' Once a case-mode write fails, this flag stays set. Later calls then
                             ' always use SetValue, because this method never clears it.
                             If CaseModeFailed Then
-                                o.SetValue(e, v)
+                                field.SetValue(entity, v)
                             Else
-                                ' Each mode name maps to an index of e.Value from 0 to 7. An
+                                ' Each mode name maps to an index of entity.Value from 0 to 7. An
                                 ' unlisted mode writes nothing and raises no error.
-                                Select Case o.AutoCaseMode.CaseMode
+                                Select Case field.AutoCaseMode.CaseMode
                                     Case "Lower"
-                                        e.Value(0) = v
+                                        entity.Value(0) = v
                                     Case "Mixed"
-                                        e.Value(1) = v
+                                        entity.Value(1) = v
                                     Case "Native"
-                                        e.Value(2) = v
+                                        entity.Value(2) = v
                                     Case "Upper"
-                                        e.Value(3) = v
+                                        entity.Value(3) = v
                                     Case "Title"
-                                        e.Value(4) = v
+                                        entity.Value(4) = v
                                     Case "Sentence"
-                                        e.Value(5) = v
+                                        entity.Value(5) = v
                                     Case "Toggle"
-                                        e.Value(6) = v
+                                        entity.Value(6) = v
                                     Case "None"
-                                        e.Value(7) = v
+                                        entity.Value(7) = v
                                 End Select
                             End If
                         Catch ex As Exception
                             CaseModeFailed = True
-                            o.SetValue(e, v)
+                            field.SetValue(entity, v)
                         End Try
                     End If
                 Catch ex As Exception
@@ -154,11 +154,11 @@ Partial Module AccessorSync
                         ' wording sends them down a different branch.
                         If Not String.Equals(ex.Message, "Value is too long for the field.") Then
                             Try
-                                Dim conv As LookupContainer.FieldConversion = New LookupContainer.FieldConversion(o.GetField.ToString, CStr(TypeKeyName(TypeKeyOf(e.GetType))))
+                                Dim conv As LookupContainer.FieldConversion = New LookupContainer.FieldConversion(field.GetField.ToString, CStr(TypeKeyName(TypeKeyOf(entity.GetType))))
                                 If NeedsLookup(conv) Then conv = LookupConversion(conv)
                                 ' Cuts the text to the field's length. For example, "ABCDEFG" with
                                 ' MaxLength 5 becomes "ABCDE".
-                                o.SetValue(e, Mid(CStr(v), 1, conv.MaxLength))
+                                field.SetValue(entity, Mid(CStr(v), 1, conv.MaxLength))
                             Catch ex2 As Exception
                                 Dim handled As Boolean = False
                                 ' The numeric fallbacks key off the original error, not the error
@@ -168,19 +168,19 @@ Partial Module AccessorSync
                                         ' Val reads only the leading number, so "12abc" gives 12.
                                         ' CInt rounds half to even, so "2.5" gives 2. An overflow
                                         ' is swallowed and leaves handled False.
-                                        o.SetValue(e, CInt(Val(v)))
+                                        field.SetValue(entity, CInt(Val(v)))
                                         handled = True
                                     Catch ex3 As Exception
                                     End Try
                                 ElseIf String.Equals(ex.Message, "Cannot convert String to Long.") Then
                                     Try
-                                        o.SetValue(e, CDec(Val(v)))
+                                        field.SetValue(entity, CDec(Val(v)))
                                         handled = True
                                     Catch ex3 As Exception
                                     End Try
                                 ElseIf String.Equals(ex.Message, "Cannot convert String to Double.") Then
                                     Try
-                                        o.SetValue(e, ToNumber(Val(v)))
+                                        field.SetValue(entity, ToNumber(Val(v)))
                                         handled = True
                                     Catch ex3 As Exception
                                     End Try
@@ -190,7 +190,7 @@ Partial Module AccessorSync
                                 If Not handled And rethrow Then Throw ex
                                 Try
                                     If Not handled And DeveloperMode Then
-                                        MsgBox("There is an issue setting the value of the field " & o.GetField.ToString & " to {" & v & "}" & " because of an error: " & ex.Message, MsgBoxStyle.OkOnly)
+                                        MsgBox("There is an issue setting the value of the field " & field.GetField.ToString & " to {" & v & "}" & " because of an error: " & ex.Message, MsgBoxStyle.OkOnly)
                                     End If
                                 Catch ex3 As Exception
                                 End Try
@@ -212,10 +212,10 @@ Partial Module AccessorSync
                                     Case "DateTime"
                                         kind = FieldKind.DateTime
                                 End Select
-                                RegisterFieldKind(o.GetField.ToString, kind, False)
-                                Dim conv As LookupContainer.FieldConversion = New LookupContainer.FieldConversion(o.GetField.ToString, CStr(TypeKeyName(TypeKeyOf(e.GetType))))
+                                RegisterFieldKind(field.GetField.ToString, kind, False)
+                                Dim conv As LookupContainer.FieldConversion = New LookupContainer.FieldConversion(field.GetField.ToString, CStr(TypeKeyName(TypeKeyOf(entity.GetType))))
                                 If NeedsLookup(conv) Then conv = LookupConversion(conv)
-                                o.SetValue(e, Mid(CStr(v), 1, conv.MaxLength))
+                                field.SetValue(entity, Mid(CStr(v), 1, conv.MaxLength))
                             Catch ex2 As Exception
                                 Throw ex2
                             End Try
@@ -227,7 +227,7 @@ Partial Module AccessorSync
                         Try
                             If Not rethrow Then
                                 If DeveloperMode Then
-                                    MsgBox("There is an issue processing the field " & o.GetField.ToString & ", because of: " & ex2.Message, MsgBoxStyle.OkOnly)
+                                    MsgBox("There is an issue processing the field " & field.GetField.ToString & ", because of: " & ex2.Message, MsgBoxStyle.OkOnly)
                                 End If
                             Else
                                 Throw ex2

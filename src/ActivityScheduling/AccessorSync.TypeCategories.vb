@@ -4,12 +4,12 @@ Namespace ActivityScheduling
     Partial Friend Module AccessorSync
 
         <MethodImpl(MethodImplOptions.NoInlining)> _
-        Public Function GetTypeCategory(ByVal e As Type) As FieldDataKind
-            Dim s As String = DirectCast(NormalizeName(ReadTypeName(e)), String)
+        Public Function GetTypeCategory(ByVal type As Type) As FieldDataKind
+            Dim typeName As String = DirectCast(NormalizeName(ReadTypeName(type)), String)
 
             ' Any type name not listed falls through to Text, so an unlisted numeric or date type
             ' is treated as text and never rejected.
-            Select Case s
+            Select Case typeName
                 Case DecodeString(22450), DecodeString(22480)
                     Return FieldDataKind.Text
                 Case DecodeString(21930), DecodeString(22496), DecodeString(22528), DecodeString(22546), _
@@ -29,19 +29,19 @@ Namespace ActivityScheduling
         End Function
 
         <MethodImpl(MethodImplOptions.NoInlining)> _
-        Public Function GetValueCategory(ByVal e As Object) As FieldDataKind
+        Public Function GetValueCategory(ByVal value As Object) As FieldDataKind
             ' A null value matches no TypeOf test and ends as Text. Only a boxed Integer or Double
             ' counts as a number, so Long, Decimal or Single values also become Text, and no value
             ' is ever classed as Identifier.
-            If TypeOf e Is String Then
+            If TypeOf value Is String Then
                 Return FieldDataKind.Text
-            ElseIf TypeOf e Is Integer Then
+            ElseIf TypeOf value Is Integer Then
                 Return FieldDataKind.WholeNumber
-            ElseIf TypeOf e Is Double Then
+            ElseIf TypeOf value Is Double Then
                 Return FieldDataKind.Number
-            ElseIf TypeOf e Is DateTime Then
+            ElseIf TypeOf value Is DateTime Then
                 Return FieldDataKind.DateValue
-            ElseIf TypeOf e Is Boolean Then
+            ElseIf TypeOf value Is Boolean Then
                 Return FieldDataKind.Flag
             Else
                 Return FieldDataKind.Text
