@@ -287,16 +287,16 @@ Public Class FieldTests
     Public Sub RecordManagerIsAssigned()
         Dim user As New Act.Framework.Users.User With {.UserName = "ann"}
         Dim note As Object = New Act.Framework.Notes.Note(fw)
-        AccessorSync.AssignEntityValue(note, user)
+        AccessorSync.AssignRecordManager(note, user)
         Xunit.Assert.Equal(user.ID, DirectCast(note, Act.Framework.Notes.Note).RecordManagerID)
         ' The contact's Case label is emptied: contacts are left as they are.
         Dim c As Object = contact
-        AccessorSync.AssignEntityValue(c, user)
+        AccessorSync.AssignRecordManager(c, user)
         Xunit.Assert.Null(contact.RecordManager)
         Dim history As Object = New Act.Framework.Histories.History(fw)
-        AccessorSync.AssignEntityValue(history, user)
+        AccessorSync.AssignRecordManager(history, user)
         Xunit.Assert.Equal(user.ID, DirectCast(history, Act.Framework.Histories.History).RecordManagerID)
-        Xunit.Assert.Throws(Of InvalidCastException)(Sub() AccessorSync.AssignEntityValue(note, "ann"))
+        Xunit.Assert.Throws(Of InvalidCastException)(Sub() AccessorSync.AssignRecordManager(note, "ann"))
     End Sub
 
     <Xunit.Fact>

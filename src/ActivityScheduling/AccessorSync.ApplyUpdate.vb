@@ -37,7 +37,7 @@ Partial Module AccessorSync
             sProgress = "Updating Property " & sPropertyOrKey
 
             If LCase(CStr(sPropertyOrKey)) = "" Then
-                AssignEntityValue(o, CStr(vNewValue))
+                AssignRecordManager(o, CStr(vNewValue))
                 Exit Sub
             End If
 

@@ -177,7 +177,7 @@ Partial Friend Module AccessorSync
     ''' type name, so a type not listed is left untouched. manager must be a User, or CType throws.
     ''' The Note and History branches read user.ID and so need manager to be non-null.
     ''' </summary>
-    Public Sub AssignEntityValue(ByRef entity As Object, ByVal manager As Object)
+    Public Sub AssignRecordManager(ByRef entity As Object, ByVal manager As Object)
         Dim entityTypeName As String = entity.GetType().FullName
         Dim user As User = CType(manager, User)
         Dim opportunity As Opportunity
