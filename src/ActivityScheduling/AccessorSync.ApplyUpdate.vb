@@ -3,14 +3,14 @@ Imports App.Reporting
 
 Namespace ActivityScheduling
 Partial Module AccessorSync
-    Public Sub ApplyUpdate(ByVal o As Object, ByVal sPropertyOrKey As Object, ByVal vNewValue As Object, Optional ByVal bAsExactString As Boolean = False, Optional ByVal bThrowErrorIfFieldNotFound As Boolean = False, Optional ByVal bIgnoreEmptyValues As Boolean = False)
+    Public Sub ApplyUpdate(ByVal oEntity As Object, ByVal sPropertyOrKey As Object, ByVal vNewValue As Object, Optional ByVal bAsExactString As Boolean = False, Optional ByVal bThrowErrorIfFieldNotFound As Boolean = False, Optional ByVal bIgnoreEmptyValues As Boolean = False)
         Dim sProgress As String = ""
 
         Try
             sProgress = ""
             Dim sEntityType As String
             Dim sProp As String = DirectCast(sPropertyOrKey, String)
-            sEntityType = LCase(o.GetType.Name.ToString)
+            sEntityType = LCase(oEntity.GetType.Name.ToString)
             Dim oFieldDescriptor As Object = GetFieldDescriptorByFieldName(sProp, sEntityType, False, False)
 
             If oFieldDescriptor Is Nothing Then
@@ -37,7 +37,7 @@ Partial Module AccessorSync
             sProgress = "Updating Property " & sPropertyOrKey
 
             If LCase(CStr(sPropertyOrKey)) = "" Then
-                AssignRecordManager(o, CStr(vNewValue))
+                AssignRecordManager(oEntity, CStr(vNewValue))
                 Exit Sub
             End If
 
@@ -45,21 +45,21 @@ Partial Module AccessorSync
                 Dim oConnection As New SqlConnection(SqlConnectionString)
                 oConnection.Open()
                 oConnection.ChangeDatabase(ActFramework.DatabaseName)
-                Dim sEntityTypeName As String = o.GetType.ToString
+                Dim sEntityTypeName As String = oEntity.GetType.ToString
                 If sEntityTypeName = GetType(Act.Framework.Contacts.Contact).ToString Then
-                    Dim oCommand As New SqlCommand("" & CDate(vNewValue).ToShortDateString & "" & CDate(vNewValue).ToShortTimeString & "" & CallByName(o, "", CallType.Get).ToString & "", oConnection)
+                    Dim oCommand As New SqlCommand("" & CDate(vNewValue).ToShortDateString & "" & CDate(vNewValue).ToShortTimeString & "" & CallByName(oEntity, "", CallType.Get).ToString & "", oConnection)
                     oCommand.ExecuteNonQuery()
                     oCommand.Dispose()
                 ElseIf sEntityTypeName = GetType(Act.Framework.Groups.Group).ToString Then
-                    Dim oCommand As New SqlCommand("" & CDate(vNewValue).ToShortDateString & "" & CDate(vNewValue).ToShortTimeString & "" & CallByName(o, "", CallType.Get).ToString & "", oConnection)
+                    Dim oCommand As New SqlCommand("" & CDate(vNewValue).ToShortDateString & "" & CDate(vNewValue).ToShortTimeString & "" & CallByName(oEntity, "", CallType.Get).ToString & "", oConnection)
                     oCommand.ExecuteNonQuery()
                     oCommand.Dispose()
                 ElseIf sEntityTypeName = GetType(Act.Framework.Companies.Company).ToString Then
-                    Dim oCommand As New SqlCommand("" & CDate(vNewValue).ToShortDateString & "" & CDate(vNewValue).ToShortTimeString & "" & CallByName(o, "", CallType.Get).ToString & "", oConnection)
+                    Dim oCommand As New SqlCommand("" & CDate(vNewValue).ToShortDateString & "" & CDate(vNewValue).ToShortTimeString & "" & CallByName(oEntity, "", CallType.Get).ToString & "", oConnection)
                     oCommand.ExecuteNonQuery()
                     oCommand.Dispose()
                 ElseIf sEntityTypeName = GetType(Act.Framework.Opportunities.Opportunity).ToString Then
-                    Dim oCommand As New SqlCommand("" & CDate(vNewValue).ToShortDateString & "" & CDate(vNewValue).ToShortTimeString & "" & CallByName(o, "", CallType.Get).ToString & "", oConnection)
+                    Dim oCommand As New SqlCommand("" & CDate(vNewValue).ToShortDateString & "" & CDate(vNewValue).ToShortTimeString & "" & CallByName(oEntity, "", CallType.Get).ToString & "", oConnection)
                     oCommand.ExecuteNonQuery()
                     oCommand.Dispose()
                 End If
@@ -73,21 +73,21 @@ Partial Module AccessorSync
                 oConnection.ChangeDatabase(ActFramework.DatabaseName)
                 Dim oTable As DataTable = ReportFormatter.FillDataTableWithRetry(oConnection, "" & Replace(CStr(vNewValue), "", "") & "")
                 If oTable.Rows.Count > 0 Then
-                    Dim sEntityTypeName As String = o.GetType.ToString
+                    Dim sEntityTypeName As String = oEntity.GetType.ToString
                     If sEntityTypeName = GetType(Act.Framework.Contacts.Contact).ToString Then
-                        Dim oCommand As New SqlCommand("" & oTable.Rows(0)("").ToString.ToLower & "" & CallByName(o, "", CallType.Get).ToString & "", oConnection)
+                        Dim oCommand As New SqlCommand("" & oTable.Rows(0)("").ToString.ToLower & "" & CallByName(oEntity, "", CallType.Get).ToString & "", oConnection)
                         oCommand.ExecuteNonQuery()
                         oCommand.Dispose()
                     ElseIf sEntityTypeName = GetType(Act.Framework.Groups.Group).ToString Then
-                        Dim oCommand As New SqlCommand("" & oTable.Rows(0)("").ToString.ToLower & "" & CallByName(o, "", CallType.Get).ToString & "", oConnection)
+                        Dim oCommand As New SqlCommand("" & oTable.Rows(0)("").ToString.ToLower & "" & CallByName(oEntity, "", CallType.Get).ToString & "", oConnection)
                         oCommand.ExecuteNonQuery()
                         oCommand.Dispose()
                     ElseIf sEntityTypeName = GetType(Act.Framework.Companies.Company).ToString Then
-                        Dim oCommand As New SqlCommand("" & oTable.Rows(0)("").ToString.ToLower & "" & CallByName(o, "", CallType.Get).ToString & "", oConnection)
+                        Dim oCommand As New SqlCommand("" & oTable.Rows(0)("").ToString.ToLower & "" & CallByName(oEntity, "", CallType.Get).ToString & "", oConnection)
                         oCommand.ExecuteNonQuery()
                         oCommand.Dispose()
                     ElseIf sEntityTypeName = GetType(Act.Framework.Opportunities.Opportunity).ToString Then
-                        Dim oCommand As New SqlCommand("" & oTable.Rows(0)("").ToString.ToLower & "" & CallByName(o, "", CallType.Get).ToString & "", oConnection)
+                        Dim oCommand As New SqlCommand("" & oTable.Rows(0)("").ToString.ToLower & "" & CallByName(oEntity, "", CallType.Get).ToString & "", oConnection)
                         oCommand.ExecuteNonQuery()
                         oCommand.Dispose()
                     End If
@@ -97,11 +97,11 @@ Partial Module AccessorSync
             End If
 
             If LCase(CStr(sPropertyOrKey)) = "" Then
-                Dim oContact As Act.Framework.Contacts.Contact = CType(o, Act.Framework.Contacts.Contact)
-                Dim sFirstName As String = CStr(CallByName(o, "", CallType.Get))
-                Dim sLastName As String = CStr(CallByName(o, "", CallType.Get))
+                Dim oContact As Act.Framework.Contacts.Contact = CType(oEntity, Act.Framework.Contacts.Contact)
+                Dim sFirstName As String = CStr(CallByName(oEntity, "", CallType.Get))
+                Dim sLastName As String = CStr(CallByName(oEntity, "", CallType.Get))
                 Dim sMiddleName As String = ""
-                Dim sRemaining As String = CStr(CallByName(o, "", CallType.Get))
+                Dim sRemaining As String = CStr(CallByName(oEntity, "", CallType.Get))
                 Dim sPrefix As String = ""
                 Dim sSuffix As String = ""
                 If Len(sFirstName) > 0 Then
@@ -149,11 +149,11 @@ Partial Module AccessorSync
             End If
 
             If LCase(CStr(sPropertyOrKey)) = "" Or LCase(CStr(sPropertyOrKey)) = "" Then
-                Dim oContact As Act.Framework.Contacts.Contact = CType(o, Act.Framework.Contacts.Contact)
-                Dim sFirstName As String = Trim(CStr(CallByName(o, "", CallType.Get)))
-                Dim sLastName As String = Trim(CStr(CallByName(o, "", CallType.Get)))
+                Dim oContact As Act.Framework.Contacts.Contact = CType(oEntity, Act.Framework.Contacts.Contact)
+                Dim sFirstName As String = Trim(CStr(CallByName(oEntity, "", CallType.Get)))
+                Dim sLastName As String = Trim(CStr(CallByName(oEntity, "", CallType.Get)))
                 Dim sMiddleName As String = ""
-                Dim sRemaining As String = Trim(CStr(CallByName(o, "", CallType.Get)))
+                Dim sRemaining As String = Trim(CStr(CallByName(oEntity, "", CallType.Get)))
                 Dim sPrefix As String = ""
                 Dim sSuffix As String = ""
                 If Len(sFirstName) > 0 Then
@@ -201,11 +201,11 @@ Partial Module AccessorSync
             End If
 
             If LCase(CStr(sPropertyOrKey)) = "" Then
-                Dim oContact As Act.Framework.Contacts.Contact = CType(o, Act.Framework.Contacts.Contact)
-                Dim sFirstName As String = Trim(CStr(CallByName(o, "", CallType.Get)))
-                Dim sLastName As String = Trim(CStr(CallByName(o, "", CallType.Get)))
+                Dim oContact As Act.Framework.Contacts.Contact = CType(oEntity, Act.Framework.Contacts.Contact)
+                Dim sFirstName As String = Trim(CStr(CallByName(oEntity, "", CallType.Get)))
+                Dim sLastName As String = Trim(CStr(CallByName(oEntity, "", CallType.Get)))
                 Dim sMiddleName As String = ""
-                Dim sRemaining As String = Trim(CStr(CallByName(o, "", CallType.Get)))
+                Dim sRemaining As String = Trim(CStr(CallByName(oEntity, "", CallType.Get)))
                 Dim sPrefix As String = ""
                 Dim sSuffix As String = ""
                 If Len(sFirstName) > 0 Then
@@ -239,21 +239,21 @@ Partial Module AccessorSync
             End If
 
             If LCase(CStr(sPropertyOrKey)) = "" Then
-                CallByName(o, "", CallType.Let, CStr(vNewValue))
+                CallByName(oEntity, "", CallType.Let, CStr(vNewValue))
                 Exit Sub
             End If
 
             If LCase(CStr(sPropertyOrKey)) = "" Then
-                CallByName(o, "", CallType.Let, CStr(CallByName(o, "", CallType.Get)) & "" & CStr(vNewValue))
+                CallByName(oEntity, "", CallType.Let, CStr(CallByName(oEntity, "", CallType.Get)) & "" & CStr(vNewValue))
                 Exit Sub
             End If
 
             If LCase(CStr(sPropertyOrKey)) = "" Then
-                CallByName(o, "", CallType.Let, CStr(vNewValue) & "" & CStr(CallByName(o, "", CallType.Get)))
+                CallByName(oEntity, "", CallType.Let, CStr(vNewValue) & "" & CStr(CallByName(oEntity, "", CallType.Get)))
                 Exit Sub
             End If
 
-            If LCase(CStr(sPropertyOrKey)) = "" And o.GetType.ToString.Contains("") Then
+            If LCase(CStr(sPropertyOrKey)) = "" And oEntity.GetType.ToString.Contains("") Then
                 Dim oStage As Act.Framework.Opportunities.Stage = Nothing
                 For iProcess As Integer = 0 To ActFramework.Opportunities.GetProcesses.Length - 1
                     If ActFramework.Opportunities.GetProcesses()(iProcess).Name.ToLower = CStr(vNewValue).ToLower Then
@@ -262,23 +262,23 @@ Partial Module AccessorSync
                     End If
                 Next
                 If (New Version(ActFramework.ApplicationVersion.ToString)).Major >= 12 Then
-                    CallByName(o, "", CallType.Let, oStage)
+                    CallByName(oEntity, "", CallType.Let, oStage)
                     Exit Sub
                 End If
-                CallByName(o, "", CallType.Method, oStage, ActFramework.CurrentUser)
+                CallByName(oEntity, "", CallType.Method, oStage, ActFramework.CurrentUser)
                 Exit Sub
             End If
 
-            If LCase(CStr(sPropertyOrKey)) = "" And o.GetType.ToString.Contains("") Then
+            If LCase(CStr(sPropertyOrKey)) = "" And oEntity.GetType.ToString.Contains("") Then
                 Dim oStage As Act.Framework.Opportunities.Stage = Nothing
                 Dim sProcessName As String = ""
                 Try
-                    sProcessName = CStr(CallByName(o, "", CallType.Get))
+                    sProcessName = CStr(CallByName(oEntity, "", CallType.Get))
                 Catch ex As Exception
                 End Try
                 If Len(Trim(sProcessName)) = 0 Then
                     Try
-                        sProcessName = CStr(CallByName(CallByName(CallByName(o, "", CallType.Get), "", CallType.Get), "", CallType.Get))
+                        sProcessName = CStr(CallByName(CallByName(CallByName(oEntity, "", CallType.Get), "", CallType.Get), "", CallType.Get))
                     Catch ex As Exception
                     End Try
                 End If
@@ -293,10 +293,10 @@ Partial Module AccessorSync
                     End If
                 Next
                 If (New Version(ActFramework.ApplicationVersion.ToString)).Major >= 12 Then
-                    CallByName(o, "", CallType.Let, oStage)
+                    CallByName(oEntity, "", CallType.Let, oStage)
                     Exit Sub
                 End If
-                CallByName(o, "", CallType.Method, oStage, ActFramework.CurrentUser)
+                CallByName(oEntity, "", CallType.Method, oStage, ActFramework.CurrentUser)
                 Exit Sub
             End If
 
@@ -322,37 +322,37 @@ Partial Module AccessorSync
                     If oContactField Is Nothing Then
                         oContactField = CType(GetFieldDescriptorByFieldName(sProp, sEntityType, True, True), Act.Framework.Contacts.ContactFieldDescriptor)
                     End If
-                    ApplyFieldValue(o, oContactField, vNewValue, bIgnoreEmptyValues)
+                    ApplyFieldValue(oEntity, oContactField, vNewValue, bIgnoreEmptyValues)
                 Case ""
                     Dim oCompanyField As Act.Framework.Companies.CompanyFieldDescriptor = CType(oFieldDescriptor, Act.Framework.Companies.CompanyFieldDescriptor)
                     If oCompanyField Is Nothing Then
                         oCompanyField = CType(GetFieldDescriptorByFieldName(sProp, sEntityType, True, True), Act.Framework.Companies.CompanyFieldDescriptor)
                     End If
-                    ApplyFieldValue(o, oCompanyField, vNewValue, bIgnoreEmptyValues)
+                    ApplyFieldValue(oEntity, oCompanyField, vNewValue, bIgnoreEmptyValues)
                 Case ""
                     Dim oGroupField As Act.Framework.Groups.GroupFieldDescriptor = CType(oFieldDescriptor, Act.Framework.Groups.GroupFieldDescriptor)
                     If oGroupField Is Nothing Then
                         oGroupField = CType(GetFieldDescriptorByFieldName(sProp, sEntityType, True, True), Act.Framework.Groups.GroupFieldDescriptor)
                     End If
-                    ApplyFieldValue(o, oGroupField, vNewValue, bIgnoreEmptyValues)
+                    ApplyFieldValue(oEntity, oGroupField, vNewValue, bIgnoreEmptyValues)
                 Case ""
                     Dim oNoteField As Act.Framework.Notes.NoteFieldDescriptor = CType(oFieldDescriptor, Act.Framework.Notes.NoteFieldDescriptor)
                     If oNoteField Is Nothing Then
                         oNoteField = CType(GetFieldDescriptorByFieldName(sProp, sEntityType, True, True), Act.Framework.Notes.NoteFieldDescriptor)
                     End If
-                    ApplyFieldValue(o, oNoteField, vNewValue, bIgnoreEmptyValues)
+                    ApplyFieldValue(oEntity, oNoteField, vNewValue, bIgnoreEmptyValues)
                 Case ""
                     Dim oHistoryField As Act.Framework.Histories.HistoryFieldDescriptor = CType(oFieldDescriptor, Act.Framework.Histories.HistoryFieldDescriptor)
                     If oHistoryField Is Nothing Then
                         oHistoryField = CType(GetFieldDescriptorByFieldName(sProp, sEntityType, True, True), Act.Framework.Histories.HistoryFieldDescriptor)
                     End If
-                    ApplyFieldValue(o, oHistoryField, vNewValue, bIgnoreEmptyValues)
+                    ApplyFieldValue(oEntity, oHistoryField, vNewValue, bIgnoreEmptyValues)
                 Case ""
                     Dim oEntityField As Act.Framework.MutableEntities.MutableEntityFieldDescriptor = CType(oFieldDescriptor, Act.Framework.MutableEntities.MutableEntityFieldDescriptor)
                     If oEntityField Is Nothing Then
                         oEntityField = CType(GetFieldDescriptorByFieldName(sProp, sEntityType, True, True), Act.Framework.MutableEntities.MutableEntityFieldDescriptor)
                     End If
-                    ApplyFieldValue(o, oEntityField, vNewValue, bIgnoreEmptyValues)
+                    ApplyFieldValue(oEntity, oEntityField, vNewValue, bIgnoreEmptyValues)
                 Case "", ""
                     Dim oField As Object = Nothing
                     Try
@@ -377,13 +377,13 @@ Partial Module AccessorSync
                         End If
                     Catch ex As Exception
                     End Try
-                    ApplyFieldValue(o, oField, vNewValue, bIgnoreEmptyValues)
+                    ApplyFieldValue(oEntity, oField, vNewValue, bIgnoreEmptyValues)
                 Case ""
                     Dim oContactField As Act.Framework.Contacts.ContactFieldDescriptor = CType(oFieldDescriptor, Act.Framework.Contacts.ContactFieldDescriptor)
                     If oContactField Is Nothing Then
                         oContactField = CType(GetFieldDescriptorByFieldName(sPropertyOrKey, sProp, True, True), Act.Framework.Contacts.ContactFieldDescriptor)
                     End If
-                    ApplyFieldValue(o, oContactField, vNewValue, bIgnoreEmptyValues)
+                    ApplyFieldValue(oEntity, oContactField, vNewValue, bIgnoreEmptyValues)
             End Select
         Catch ex As Exception
             If bThrowErrorIfFieldNotFound Then
