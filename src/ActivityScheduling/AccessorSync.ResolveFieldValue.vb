@@ -1,18 +1,18 @@
 Namespace ActivityScheduling
     Partial Module AccessorSync
         Public Function ResolveFieldValue(ByVal entity As Object, ByVal fieldName As Object, Optional ByVal silent As Boolean = False, Optional ByVal skipKeyCheck As Boolean = False, Optional ByVal asText As Boolean = True) As Object
-            Dim er As String = ""
+            Dim stage As String = ""
             Try
-                er = GetString(23014)
+                stage = GetString(23014)
                 InitializeLookups()
-                er = GetString(23070)
+                stage = GetString(23070)
                 Dim tableName As String = CStr(GetTableName(GetTypeName(entity.GetType())))
-                er = GetString(23176)
+                stage = GetString(23176)
                 Dim conversion As New LookupContainer.FieldConversion(DirectCast(fieldName, String), entity)
                 Dim fields As String, values As String
 
                 If Not skipKeyCheck Then
-                    er = GetString(23222)
+                    stage = GetString(23222)
                     If CStr(fieldName) = GetString(19388) Or CStr(fieldName) = tableName & GetString(19388) Then
                         Select Case tableName
                             Case GetString(164)
@@ -99,12 +99,12 @@ Namespace ActivityScheduling
                         values = CallByName(entity, GetString(19388), CallType.Get).ToString
                 End Select
 
-                er = GetString(23330)
+                stage = GetString(23330)
                 If IsMapped(conversion) Then
-                    er = GetString(23370)
+                    stage = GetString(23370)
                     conversion = ResolveConversion(conversion)
 
-                    er = GetString(23420)
+                    stage = GetString(23420)
                     Dim retValue As Object
                     Dim fieldSource As Object = GetFieldAccessor(conversion.SourceTable, conversion.SourceField, False, False)
                     Dim firstValue As String = ""
@@ -164,10 +164,10 @@ Namespace ActivityScheduling
                     End If
 
                     retValue = tObj
-                    er = GetString(23696)
+                    stage = GetString(23696)
                     If retValue IsNot Nothing AndAlso (InStr(CStr(fieldName), GetString(23810)) > 0 And NullToEmpty(retValue) = "") Then retValue = ResolveText(GetString(23822))
 
-                    er = GetString(23866)
+                    stage = GetString(23866)
                     If asText Then
                         If retValue IsNot Nothing Then
                             Select Case CType(CallByName(conversion.TargetField, GetString(12706), CallType.Get), Act.Framework.Database.FieldDataType)
@@ -190,7 +190,7 @@ Namespace ActivityScheduling
 
             Catch ex As Exception
                 If Not silent Then
-                    MsgBox(GetString(23964) & DescribeItem(GetCurrentItem()) & GetString(23988) & DirectCast(fieldName, String) & GetString(24020) & entity.GetType().ToString & GetString(1464) & er, MsgBoxStyle.OkOnly)
+                    MsgBox(GetString(23964) & DescribeItem(GetCurrentItem()) & GetString(23988) & DirectCast(fieldName, String) & GetString(24020) & entity.GetType().ToString & GetString(1464) & stage, MsgBoxStyle.OkOnly)
                 Else
                     Return Nothing
                 End If
