@@ -82,7 +82,7 @@ Partial Friend Module AccessorSync
             ' a DBNull result is swallowed and 0 is returned.
             If length = 0 Then
                 Try
-                    conn = New SqlConnection(CStr(GetConnectionString()))
+                    conn = New SqlConnection(GetConnectionString())
                     conn.Open()
                     kindName = [Enum].GetName(GetType(FieldKind), kind)
                     length = CInt(New SqlCommand("TEXT_1" & Replace(kindName, "TEXT_2", "TEXT_3") & "TEXT_4" & Replace(field, "TEXT_2", "TEXT_3") & "TEXT_2", conn).ExecuteScalar())

@@ -16,7 +16,6 @@ Namespace ActivityScheduling
         ''' <returns>The telephone number without its extension marker, or an empty string for a number with an extension.</returns>
         ''' <remarks></remarks>
         Public Function NormalizePhoneNumber(ByVal telNumber As Object, ByVal tType As FieldKind) As String
-            Dim result As String
             ' The FieldKind value is converted to RecordType by its underlying number, so both
             ' enums must keep matching values for each kind.
             Dim recType As RecordType = CType(tType, RecordType)
@@ -36,8 +35,7 @@ Namespace ActivityScheduling
                 ' Numbers shorter than ten characters make Mid throw, which is swallowed, so they
                 ' go on to tokenizing.
                 If Mid(telNumber, Len(telNumber) - 9, 10) = " Extension" Then
-                    result = ""
-                    Return result
+                    Return ""
                 End If
             Catch ex As Exception
             End Try
@@ -57,8 +55,7 @@ Namespace ActivityScheduling
 
             ' The tokenized PhoneTemplate is not returned; the caller gets the text as cleaned
             ' above.
-            result = CStr(telNumber)
-            Return result
+            Return CStr(telNumber)
         End Function
 
         Private Sub ProvisionTemplate(ByVal kind As FieldKind)
