@@ -22,14 +22,6 @@ Namespace ActivityScheduling
         Public Function AllAccessors(ByVal manager As Object) As Object
             Return DirectCast(manager, Act.Framework.AccessorManager).ToArray()
         End Function
-        ''' same parameter list as Microsoft.VisualBasic.CompilerServices.NewLateBinding.LateGet
-        Public Function GetLateMember(ByVal instance As Object, ByVal type As Type, ByVal memberName As String, ByVal arguments As Object(), ByVal argumentNames As String(), ByVal typeArguments As Type(), ByVal copyBack As Boolean()) As Object
-            Return Microsoft.VisualBasic.CompilerServices.NewLateBinding.LateGet(instance, type, memberName, arguments, argumentNames, typeArguments, copyBack)
-        End Function
-        ''' same parameter list as Microsoft.VisualBasic.CompilerServices.NewLateBinding.LateCall
-        Public Function CallLateMember(ByVal instance As Object, ByVal type As Type, ByVal memberName As String, ByVal arguments As Object(), ByVal argumentNames As String(), ByVal typeArguments As Type(), ByVal copyBack As Boolean(), ByVal ignoreReturn As Boolean) As Object
-            Return Microsoft.VisualBasic.CompilerServices.NewLateBinding.LateCall(instance, type, memberName, arguments, argumentNames, typeArguments, copyBack, ignoreReturn)
-        End Function
         ''' <summary>The same as CompanyContactUpdater.General.NormalizeText.</summary>
         Public Function NormalizeText(ByVal text As Object) As Object
             Return CompanyContactUpdater.General.NormalizeText(text)

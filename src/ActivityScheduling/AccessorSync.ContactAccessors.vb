@@ -15,8 +15,8 @@ Namespace ActivityScheduling
             Try
                 ' This is the same member the save step calls at the end. Any failure is ignored
                 ' so syncing still goes ahead.
-                If CBool(GetLateMember(record, Nothing, GetString(26386), New Object() {}, Nothing, Nothing, Nothing)) Then
-                    CallLateMember(record, Nothing, GetString(7710), New Object() {}, Nothing, Nothing, Nothing, True)
+                If CBool(NewLateBinding.LateGet(record, Nothing, GetString(26386), New Object() {}, Nothing, Nothing, Nothing)) Then
+                    NewLateBinding.LateCall(record, Nothing, GetString(7710), New Object() {}, Nothing, Nothing, Nothing, True)
                 End If
             Catch ex As Exception
             End Try
@@ -42,7 +42,7 @@ Namespace ActivityScheduling
                     Dim copyBack As Boolean() = New Boolean() {True}
                     ' copyBack lets the call replace record. If both lookups fail, the list stays empty
                     ' and nothing is removed or saved.
-                    Dim result As Object = GetLateMember(PrimaryManager(Host()), Nothing, GetString(26400), args, Nothing, Nothing, copyBack)
+                    Dim result As Object = NewLateBinding.LateGet(PrimaryManager(Host()), Nothing, GetString(26400), args, Nothing, Nothing, copyBack)
                     If copyBack(0) Then
                         record = args(0)
                     End If
@@ -51,7 +51,7 @@ Namespace ActivityScheduling
                     Try
                         Dim args As Object() = New Object() {record}
                         Dim copyBack As Boolean() = New Boolean() {True}
-                        Dim result As Object = GetLateMember(PrimaryManager(Host()), Nothing, GetString(26428), args, Nothing, Nothing, copyBack)
+                        Dim result As Object = NewLateBinding.LateGet(PrimaryManager(Host()), Nothing, GetString(26428), args, Nothing, Nothing, copyBack)
                         If copyBack(0) Then
                             record = args(0)
                         End If
@@ -83,7 +83,7 @@ Namespace ActivityScheduling
                 Try
                     Dim args As Object() = New Object() {record}
                     Dim copyBack As Boolean() = New Boolean() {True}
-                    Dim result As Object = GetLateMember(PrimaryManager(Host()), Nothing, GetString(26400), args, Nothing, Nothing, copyBack)
+                    Dim result As Object = NewLateBinding.LateGet(PrimaryManager(Host()), Nothing, GetString(26400), args, Nothing, Nothing, copyBack)
                     If copyBack(0) Then
                         record = args(0)
                     End If
@@ -92,7 +92,7 @@ Namespace ActivityScheduling
                     Try
                         Dim args As Object() = New Object() {record}
                         Dim copyBack As Boolean() = New Boolean() {True}
-                        Dim result As Object = GetLateMember(PrimaryManager(Host()), Nothing, GetString(26428), args, Nothing, Nothing, copyBack)
+                        Dim result As Object = NewLateBinding.LateGet(PrimaryManager(Host()), Nothing, GetString(26428), args, Nothing, Nothing, copyBack)
                         If copyBack(0) Then
                             record = args(0)
                         End If
@@ -151,7 +151,7 @@ Namespace ActivityScheduling
                             Dim args As Object() = New Object() {record, Singles.ToArray()}
                             ' Only record is written back; the accessor array is passed in only.
                             Dim copyBack As Boolean() = New Boolean() {True, False}
-                            CallLateMember(PrimaryManager(Host()), Nothing, GetString(26470), args, Nothing, Nothing, copyBack, True)
+                            NewLateBinding.LateCall(PrimaryManager(Host()), Nothing, GetString(26470), args, Nothing, Nothing, copyBack, True)
                             If copyBack(0) Then
                                 record = args(0)
                             End If
@@ -159,7 +159,7 @@ Namespace ActivityScheduling
                             Try
                                 Dim args As Object() = New Object() {record, Singles.ToArray()}
                                 Dim copyBack As Boolean() = New Boolean() {True, False}
-                                CallLateMember(PrimaryManager(Host()), Nothing, GetString(26498), args, Nothing, Nothing, copyBack, True)
+                                NewLateBinding.LateCall(PrimaryManager(Host()), Nothing, GetString(26498), args, Nothing, Nothing, copyBack, True)
                                 If copyBack(0) Then
                                     record = args(0)
                                 End If
@@ -174,7 +174,7 @@ Namespace ActivityScheduling
                     Try
                         Dim args As Object() = New Object() {record, Singles.ToArray()}
                         Dim copyBack As Boolean() = New Boolean() {True, False}
-                        CallLateMember(SecondManager(Host()), Nothing, GetString(26470), args, Nothing, Nothing, copyBack, True)
+                        NewLateBinding.LateCall(SecondManager(Host()), Nothing, GetString(26470), args, Nothing, Nothing, copyBack, True)
                         If copyBack(0) Then
                             record = args(0)
                         End If
@@ -184,7 +184,7 @@ Namespace ActivityScheduling
                     Try
                         Dim args As Object() = New Object() {record, Singles.ToArray()}
                         Dim copyBack As Boolean() = New Boolean() {True, False}
-                        CallLateMember(ThirdManager(Host()), Nothing, GetString(26470), args, Nothing, Nothing, copyBack, True)
+                        NewLateBinding.LateCall(ThirdManager(Host()), Nothing, GetString(26470), args, Nothing, Nothing, copyBack, True)
                         If copyBack(0) Then
                             record = args(0)
                         End If
@@ -194,7 +194,7 @@ Namespace ActivityScheduling
                     Try
                         Dim args As Object() = New Object() {record, Singles.ToArray()}
                         Dim copyBack As Boolean() = New Boolean() {True, False}
-                        CallLateMember(FourthManager(Host()), Nothing, GetString(26470), args, Nothing, Nothing, copyBack, True)
+                        NewLateBinding.LateCall(FourthManager(Host()), Nothing, GetString(26470), args, Nothing, Nothing, copyBack, True)
                         If copyBack(0) Then
                             record = args(0)
                         End If
@@ -206,7 +206,7 @@ Namespace ActivityScheduling
                     ' This runs whenever Copied is True, even if no type branch matched or the
                     ' store call failed. Pass Unloading to skip it. Errors are ignored.
                     If Not Unloading Then
-                        CallLateMember(record, Nothing, GetString(7710), New Object() {}, Nothing, Nothing, Nothing, True)
+                        NewLateBinding.LateCall(record, Nothing, GetString(7710), New Object() {}, Nothing, Nothing, Nothing, True)
                     End If
                 Catch ex As Exception
                 End Try
