@@ -31,7 +31,7 @@ Public Class FieldTests
         Return New Act.Framework.Contacts.ContactFieldDescriptor(fd)
     End Function
 
-    ' ---------------- 1. field definitions ----------------
+    ' ---------------- field definitions ----------------
 
     <Xunit.Fact>
     Public Sub FieldDefinitionIsReadAndChanged()
@@ -93,7 +93,7 @@ Public Class FieldTests
         Xunit.Assert.Empty(AccessorSync.GetPickListItems("None", k))
     End Sub
 
-    ' ---------------- 2. fields and templates ----------------
+    ' ---------------- fields and templates ----------------
 
     <Xunit.Fact>
     Public Sub RecordFieldsAndTemplatesAreCreated()
@@ -156,7 +156,7 @@ Public Class FieldTests
         Next
     End Sub
 
-    ' ---------------- 3. phone numbers ----------------
+    ' ---------------- phone numbers ----------------
 
     <Xunit.Fact>
     Public Sub PhoneNumberIsNormalized()
@@ -167,7 +167,7 @@ Public Class FieldTests
         Xunit.Assert.False(fw.Database.IsLocked)
     End Sub
 
-    ' ---------------- 4. length and .NET type ----------------
+    ' ---------------- length and .NET type ----------------
 
     <Xunit.Fact>
     Public Sub FieldLengthIsResolved()
@@ -200,7 +200,7 @@ Public Class FieldTests
         Xunit.Assert.Throws(Of MissingMemberException)(Function() AccessorSync.MapToClrType(Accessor(notes)))
     End Sub
 
-    ' ---------------- 5. field values ----------------
+    ' ---------------- field values ----------------
 
     <Xunit.Fact>
     Public Sub FieldValueIsWrittenConverted()
@@ -331,7 +331,7 @@ Public Class FieldTests
         Xunit.Assert.Equal(FieldDataKind.Text, AccessorSync.GetValueCategory(Nothing))
     End Sub
 
-    ' ---------------- 6. record access ----------------
+    ' ---------------- record access ----------------
 
     <Xunit.Fact>
     Public Sub AccessorsAreMatchedButNotStored()
